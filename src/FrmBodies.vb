@@ -1,0 +1,7 @@
+''' <summary>
+''' The body list lives in ComboBox1; pressing Enter clicks OKButton.
+''' </summary>
+Friend Class frmBodies
+
+
+End Class
