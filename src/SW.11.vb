@@ -348,48 +348,48 @@ Partial Module SW
         ' The COM references are released after the Try block, so the release also runs after an
         ' error has been reported.
         If Not myModel Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(myModel)
+            If Runtime.InteropServices.Marshal.IsComObject(myModel) Then Runtime.InteropServices.Marshal.ReleaseComObject(myModel)
             myModel = Nothing
         End If
         If Not myfeature Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(myfeature)
+            If Runtime.InteropServices.Marshal.IsComObject(myfeature) Then Runtime.InteropServices.Marshal.ReleaseComObject(myfeature)
             myfeature = Nothing
         End If
         If Not mySketchMgr Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(mySketchMgr)
+            If Runtime.InteropServices.Marshal.IsComObject(mySketchMgr) Then Runtime.InteropServices.Marshal.ReleaseComObject(mySketchMgr)
             mySketchMgr = Nothing
         End If
         If Not myModExt Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(myModExt)
+            If Runtime.InteropServices.Marshal.IsComObject(myModExt) Then Runtime.InteropServices.Marshal.ReleaseComObject(myModExt)
             myModExt = Nothing
         End If
         If Not completefeature Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(completefeature)
+            If Runtime.InteropServices.Marshal.IsComObject(completefeature) Then Runtime.InteropServices.Marshal.ReleaseComObject(completefeature)
             completefeature = Nothing
         End If
         If Not selDat Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(selDat)
+            If Runtime.InteropServices.Marshal.IsComObject(selDat) Then Runtime.InteropServices.Marshal.ReleaseComObject(selDat)
             selDat = Nothing
         End If
 
         If Not myRefplane Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(myRefplane)
+            If Runtime.InteropServices.Marshal.IsComObject(myRefplane) Then Runtime.InteropServices.Marshal.ReleaseComObject(myRefplane)
             myRefplane = Nothing
         End If
         If Not inithelicalsketch Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(inithelicalsketch)
+            If Runtime.InteropServices.Marshal.IsComObject(inithelicalsketch) Then Runtime.InteropServices.Marshal.ReleaseComObject(inithelicalsketch)
             inithelicalsketch = Nothing
         End If
         If Not axis Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(axis)
+            If Runtime.InteropServices.Marshal.IsComObject(axis) Then Runtime.InteropServices.Marshal.ReleaseComObject(axis)
             axis = Nothing
         End If
         If Not stegsketch Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(stegsketch)
+            If Runtime.InteropServices.Marshal.IsComObject(stegsketch) Then Runtime.InteropServices.Marshal.ReleaseComObject(stegsketch)
             stegsketch = Nothing
         End If
         If Not myCallout Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(myCallout)
+            If Runtime.InteropServices.Marshal.IsComObject(myCallout) Then Runtime.InteropServices.Marshal.ReleaseComObject(myCallout)
             myCallout = Nothing
         End If
 
@@ -397,7 +397,7 @@ Partial Module SW
         If Not (bodies Is Nothing) Then
             For ix = 0 To bodies.Length - 1
                 If Not (bodies(ix) Is Nothing) Then
-                    Runtime.InteropServices.Marshal.ReleaseComObject(bodies(ix))
+                    If Runtime.InteropServices.Marshal.IsComObject(bodies(ix)) Then Runtime.InteropServices.Marshal.ReleaseComObject(bodies(ix))
                     bodies(ix) = Nothing
                 End If
             Next
@@ -407,7 +407,7 @@ Partial Module SW
         If Not (refPlane Is Nothing) Then
             For ix = 0 To refPlane.Length - 1
                 If Not (refPlane(ix) Is Nothing) Then
-                    Runtime.InteropServices.Marshal.ReleaseComObject(refPlane(ix))
+                    If Runtime.InteropServices.Marshal.IsComObject(refPlane(ix)) Then Runtime.InteropServices.Marshal.ReleaseComObject(refPlane(ix))
                     refPlane(ix) = Nothing
                 End If
             Next
@@ -416,7 +416,7 @@ Partial Module SW
         If Not (bodyset Is Nothing) Then
             For ix = 0 To bodyset.Length - 1
                 If Not (bodyset(ix) Is Nothing) Then
-                    Runtime.InteropServices.Marshal.ReleaseComObject(bodyset(ix))
+                    If Runtime.InteropServices.Marshal.IsComObject(bodyset(ix)) Then Runtime.InteropServices.Marshal.ReleaseComObject(bodyset(ix))
                     bodyset(ix) = Nothing
                 End If
             Next

@@ -313,50 +313,50 @@ Partial Module SW
         End If
         'Aufräumen
         If Not EAparameter Is Nothing Then
-            Marshal.ReleaseComObject(EAparameter)
+            If Marshal.IsComObject(EAparameter) Then Marshal.ReleaseComObject(EAparameter)
             EAparameter = Nothing
         End If
         If Not selmgr Is Nothing Then
-            Marshal.ReleaseComObject(selmgr)
+            If Marshal.IsComObject(selmgr) Then Marshal.ReleaseComObject(selmgr)
             selmgr = Nothing
         End If
         If Not activDoc Is Nothing Then
-            Marshal.ReleaseComObject(activDoc)
+            If Marshal.IsComObject(activDoc) Then Marshal.ReleaseComObject(activDoc)
             activDoc = Nothing
         End If
         If Not oldactivDoc Is Nothing Then
-            Marshal.ReleaseComObject(oldactivDoc)
+            If Marshal.IsComObject(oldactivDoc) Then Marshal.ReleaseComObject(oldactivDoc)
             oldactivDoc = Nothing
         End If
         If Not partDoc Is Nothing Then
-            Marshal.ReleaseComObject(partDoc)
+            If Marshal.IsComObject(partDoc) Then Marshal.ReleaseComObject(partDoc)
             partDoc = Nothing
         End If
         If Not featselect Is Nothing Then
-            Marshal.ReleaseComObject(featselect)
+            If Marshal.IsComObject(featselect) Then Marshal.ReleaseComObject(featselect)
             featselect = Nothing
         End If
         If Not feat Is Nothing Then
-            Marshal.ReleaseComObject(feat)
+            If Marshal.IsComObject(feat) Then Marshal.ReleaseComObject(feat)
             feat = Nothing
         End If
         If Not feateaattrib Is Nothing Then
-            Marshal.ReleaseComObject(feateaattrib)
+            If Marshal.IsComObject(feateaattrib) Then Marshal.ReleaseComObject(feateaattrib)
             feateaattrib = Nothing
         End If
         If Not attrdef Is Nothing Then
-            Marshal.ReleaseComObject(attrdef)
+            If Marshal.IsComObject(attrdef) Then Marshal.ReleaseComObject(attrdef)
             attrdef = Nothing
         End If
         If Not ent Is Nothing Then
-            Marshal.ReleaseComObject(ent)
+            If Marshal.IsComObject(ent) Then Marshal.ReleaseComObject(ent)
             ent = Nothing
         End If
         If Not infos Is Nothing Then
             ' The loop starts at index 0, which is always Nothing and is skipped by the check.
             For id = 0 To infos.Length - 1
                 If Not infos(id) Is Nothing Then
-                    Marshal.ReleaseComObject(infos(id))
+                    If Marshal.IsComObject(infos(id)) Then Marshal.ReleaseComObject(infos(id))
                     infos(id) = Nothing
                 End If
             Next
@@ -364,7 +364,7 @@ Partial Module SW
         If Not myBodies Is Nothing Then
             For id = 0 To myBodies.Length - 1
                 If Not myBodies(id) Is Nothing Then
-                    Marshal.ReleaseComObject(myBodies(id))
+                    If Marshal.IsComObject(myBodies(id)) Then Marshal.ReleaseComObject(myBodies(id))
                     myBodies(id) = Nothing
                 End If
             Next

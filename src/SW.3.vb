@@ -499,81 +499,81 @@ wrapup:
 cleanup:
 
         If Not swModel Is Nothing Then
-            Marshal.ReleaseComObject(swModel)
+            If Marshal.IsComObject(swModel) Then Marshal.ReleaseComObject(swModel)
             swModel = Nothing
 
         End If
 
         If Not swFeat Is Nothing Then
-            Marshal.ReleaseComObject(swFeat)
+            If Marshal.IsComObject(swFeat) Then Marshal.ReleaseComObject(swFeat)
             swFeat = Nothing
         End If
         If Not swModelDocExt Is Nothing Then
-            Marshal.ReleaseComObject(swModelDocExt)
+            If Marshal.IsComObject(swModelDocExt) Then Marshal.ReleaseComObject(swModelDocExt)
             swModelDocExt = Nothing
         End If
 
         If Not swCallOut Is Nothing Then
-            Marshal.ReleaseComObject(swCallOut)
+            If Marshal.IsComObject(swCallOut) Then Marshal.ReleaseComObject(swCallOut)
             swCallOut = Nothing
         End If
 
 
         If Not aContext Is Nothing Then
-            Marshal.ReleaseComObject(aContext)
+            If Marshal.IsComObject(aContext) Then Marshal.ReleaseComObject(aContext)
             aContext = Nothing
         End If
 
         If Not swSelected Is Nothing Then
-            Marshal.ReleaseComObject(swSelected)
+            If Marshal.IsComObject(swSelected) Then Marshal.ReleaseComObject(swSelected)
             swSelected = Nothing
         End If
 
         If Not swSk Is Nothing Then
-            Marshal.ReleaseComObject(swSk)
+            If Marshal.IsComObject(swSk) Then Marshal.ReleaseComObject(swSk)
             swSk = Nothing
         End If
 
 
         If Not swAttDef Is Nothing Then
-            Marshal.ReleaseComObject(swAttDef)
+            If Marshal.IsComObject(swAttDef) Then Marshal.ReleaseComObject(swAttDef)
             swAttDef = Nothing
         End If
         If Not swFeature Is Nothing Then
-            Marshal.ReleaseComObject(swFeature)
+            If Marshal.IsComObject(swFeature) Then Marshal.ReleaseComObject(swFeature)
             swFeature = Nothing
         End If
 
         If Not swEnt Is Nothing Then
-            Marshal.ReleaseComObject(swEnt)
+            If Marshal.IsComObject(swEnt) Then Marshal.ReleaseComObject(swEnt)
             swEnt = Nothing
         End If
         If Not swAtt Is Nothing Then
-            Marshal.ReleaseComObject(swAtt)
+            If Marshal.IsComObject(swAtt) Then Marshal.ReleaseComObject(swAtt)
             swAtt = Nothing
         End If
         If Not myParameter Is Nothing Then
-            Marshal.ReleaseComObject(myParameter)
+            If Marshal.IsComObject(myParameter) Then Marshal.ReleaseComObject(myParameter)
             myParameter = Nothing
         End If
 
         If Not aValue Is Nothing Then
-            Marshal.ReleaseComObject(aValue)
+            If Marshal.IsComObject(aValue) Then Marshal.ReleaseComObject(aValue)
             aValue = Nothing
         End If
 
 
         If Not aselection Is Nothing Then
-            Marshal.ReleaseComObject(aselection)
+            If Marshal.IsComObject(aselection) Then Marshal.ReleaseComObject(aselection)
             aselection = Nothing
         End If
 
         If Not i_line(0) Is Nothing Then
-            Marshal.ReleaseComObject(i_line(0))
+            If Marshal.IsComObject(i_line(0)) Then Marshal.ReleaseComObject(i_line(0))
             i_line(0) = Nothing
         End If
         If Not i_startpoint Is Nothing Then
-            Marshal.ReleaseComObject(i_startpoint)
+            If Marshal.IsComObject(i_startpoint) Then Marshal.ReleaseComObject(i_startpoint)
             i_startpoint = Nothing
         End If
 

@@ -1852,244 +1852,244 @@ Partial Module SW
         If Not part Is Nothing Then
             ' Every COM reference taken in this sub is released once and then cleared. Arrays are
             ' released element by element.
-            Runtime.InteropServices.Marshal.ReleaseComObject(part)
+            If Runtime.InteropServices.Marshal.IsComObject(part) Then Runtime.InteropServices.Marshal.ReleaseComObject(part)
             part = Nothing
         End If
 
         If Not Selection Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(Selection)
+            If Runtime.InteropServices.Marshal.IsComObject(Selection) Then Runtime.InteropServices.Marshal.ReleaseComObject(Selection)
             Selection = Nothing
         End If
 
         If Not bodyFirst Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(bodyFirst)
+            If Runtime.InteropServices.Marshal.IsComObject(bodyFirst) Then Runtime.InteropServices.Marshal.ReleaseComObject(bodyFirst)
             bodyFirst = Nothing
         End If
 
         If Not axisBody Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(axisBody)
+            If Runtime.InteropServices.Marshal.IsComObject(axisBody) Then Runtime.InteropServices.Marshal.ReleaseComObject(axisBody)
             axisBody = Nothing
         End If
 
         If Not axisStart Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(axisStart)
+            If Runtime.InteropServices.Marshal.IsComObject(axisStart) Then Runtime.InteropServices.Marshal.ReleaseComObject(axisStart)
             axisStart = Nothing
         End If
 
         If Not surfaceStart Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(surfaceStart)
+            If Runtime.InteropServices.Marshal.IsComObject(surfaceStart) Then Runtime.InteropServices.Marshal.ReleaseComObject(surfaceStart)
             surfaceStart = Nothing
         End If
 
         If Not tgl_AttDef_CAD Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(tgl_AttDef_CAD)
+            If Runtime.InteropServices.Marshal.IsComObject(tgl_AttDef_CAD) Then Runtime.InteropServices.Marshal.ReleaseComObject(tgl_AttDef_CAD)
             tgl_AttDef_CAD = Nothing
         End If
 
         If Not selectedFeature Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(selectedFeature)
+            If Runtime.InteropServices.Marshal.IsComObject(selectedFeature) Then Runtime.InteropServices.Marshal.ReleaseComObject(selectedFeature)
             selectedFeature = Nothing
         End If
 
         If Not proe_nebenmodell Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(proe_nebenmodell)
+            If Runtime.InteropServices.Marshal.IsComObject(proe_nebenmodell) Then Runtime.InteropServices.Marshal.ReleaseComObject(proe_nebenmodell)
             proe_nebenmodell = Nothing
         End If
 
         If Not tgl_AttrParam Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(tgl_AttrParam)
+            If Runtime.InteropServices.Marshal.IsComObject(tgl_AttrParam) Then Runtime.InteropServices.Marshal.ReleaseComObject(tgl_AttrParam)
             tgl_AttrParam = Nothing
         End If
 
         If Not AttParam Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(AttParam)
+            If Runtime.InteropServices.Marshal.IsComObject(AttParam) Then Runtime.InteropServices.Marshal.ReleaseComObject(AttParam)
             AttParam = Nothing
         End If
 
         If Not myBauteil Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(myBauteil)
+            If Runtime.InteropServices.Marshal.IsComObject(myBauteil) Then Runtime.InteropServices.Marshal.ReleaseComObject(myBauteil)
             myBauteil = Nothing
         End If
 
         If Not partGear Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(partGear)
+            If Runtime.InteropServices.Marshal.IsComObject(partGear) Then Runtime.InteropServices.Marshal.ReleaseComObject(partGear)
             partGear = Nothing
         End If
 
         If Not dimensionDA Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(dimensionDA)
+            If Runtime.InteropServices.Marshal.IsComObject(dimensionDA) Then Runtime.InteropServices.Marshal.ReleaseComObject(dimensionDA)
             dimensionDA = Nothing
         End If
 
         If Not dimension_zw Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(dimension_zw)
+            If Runtime.InteropServices.Marshal.IsComObject(dimension_zw) Then Runtime.InteropServices.Marshal.ReleaseComObject(dimension_zw)
             dimension_zw = Nothing
         End If
 
         If Not model_doc Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(model_doc)
+            If Runtime.InteropServices.Marshal.IsComObject(model_doc) Then Runtime.InteropServices.Marshal.ReleaseComObject(model_doc)
             model_doc = Nothing
         End If
 
         If Not selectdata Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(selectdata)
+            If Runtime.InteropServices.Marshal.IsComObject(selectdata) Then Runtime.InteropServices.Marshal.ReleaseComObject(selectdata)
             selectdata = Nothing
         End If
 
         If Not objCallout Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(objCallout)
+            If Runtime.InteropServices.Marshal.IsComObject(objCallout) Then Runtime.InteropServices.Marshal.ReleaseComObject(objCallout)
             objCallout = Nothing
         End If
 
         If Not swDimension Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(swDimension)
+            If Runtime.InteropServices.Marshal.IsComObject(swDimension) Then Runtime.InteropServices.Marshal.ReleaseComObject(swDimension)
             swDimension = Nothing
         End If
 
         If Not e_dimzw Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(e_dimzw)
+            If Runtime.InteropServices.Marshal.IsComObject(e_dimzw) Then Runtime.InteropServices.Marshal.ReleaseComObject(e_dimzw)
             e_dimzw = Nothing
         End If
 
         If Not sketch Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(sketch)
+            If Runtime.InteropServices.Marshal.IsComObject(sketch) Then Runtime.InteropServices.Marshal.ReleaseComObject(sketch)
             sketch = Nothing
         End If
 
         If Not myBody Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(myBody)
+            If Runtime.InteropServices.Marshal.IsComObject(myBody) Then Runtime.InteropServices.Marshal.ReleaseComObject(myBody)
             myBody = Nothing
         End If
 
         If Not partDimension Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(partDimension)
+            If Runtime.InteropServices.Marshal.IsComObject(partDimension) Then Runtime.InteropServices.Marshal.ReleaseComObject(partDimension)
             partDimension = Nothing
         End If
 
         If Not partDimensionDimension Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(partDimensionDimension)
+            If Runtime.InteropServices.Marshal.IsComObject(partDimensionDimension) Then Runtime.InteropServices.Marshal.ReleaseComObject(partDimensionDimension)
             partDimensionDimension = Nothing
         End If
 
         If Not moVector Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(moVector)
+            If Runtime.InteropServices.Marshal.IsComObject(moVector) Then Runtime.InteropServices.Marshal.ReleaseComObject(moVector)
             moVector = Nothing
         End If
 
         If Not mathPointxAxis Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(mathPointxAxis)
+            If Runtime.InteropServices.Marshal.IsComObject(mathPointxAxis) Then Runtime.InteropServices.Marshal.ReleaseComObject(mathPointxAxis)
             mathPointxAxis = Nothing
         End If
 
         If Not mathPointorigin Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(mathPointorigin)
+            If Runtime.InteropServices.Marshal.IsComObject(mathPointorigin) Then Runtime.InteropServices.Marshal.ReleaseComObject(mathPointorigin)
             mathPointorigin = Nothing
         End If
 
         If Not revolveFeatureDef Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(revolveFeatureDef)
+            If Runtime.InteropServices.Marshal.IsComObject(revolveFeatureDef) Then Runtime.InteropServices.Marshal.ReleaseComObject(revolveFeatureDef)
             revolveFeatureDef = Nothing
         End If
 
         If Not axis Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(axis)
+            If Runtime.InteropServices.Marshal.IsComObject(axis) Then Runtime.InteropServices.Marshal.ReleaseComObject(axis)
             axis = Nothing
         End If
 
         If Not sketchPoint Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(sketchPoint)
+            If Runtime.InteropServices.Marshal.IsComObject(sketchPoint) Then Runtime.InteropServices.Marshal.ReleaseComObject(sketchPoint)
             sketchPoint = Nothing
         End If
 
         If Not transformedAxis Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(transformedAxis)
+            If Runtime.InteropServices.Marshal.IsComObject(transformedAxis) Then Runtime.InteropServices.Marshal.ReleaseComObject(transformedAxis)
             transformedAxis = Nothing
         End If
 
         If Not transformedPlane Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(transformedPlane)
+            If Runtime.InteropServices.Marshal.IsComObject(transformedPlane) Then Runtime.InteropServices.Marshal.ReleaseComObject(transformedPlane)
             transformedPlane = Nothing
         End If
 
         If Not featureBodyAuslauf Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(featureBodyAuslauf)
+            If Runtime.InteropServices.Marshal.IsComObject(featureBodyAuslauf) Then Runtime.InteropServices.Marshal.ReleaseComObject(featureBodyAuslauf)
             featureBodyAuslauf = Nothing
         End If
 
         If Not currentsketch Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(currentsketch)
+            If Runtime.InteropServices.Marshal.IsComObject(currentsketch) Then Runtime.InteropServices.Marshal.ReleaseComObject(currentsketch)
             currentsketch = Nothing
         End If
 
         If Not myFeature Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(myFeature)
+            If Runtime.InteropServices.Marshal.IsComObject(myFeature) Then Runtime.InteropServices.Marshal.ReleaseComObject(myFeature)
             myFeature = Nothing
         End If
 
         If Not skpatternfeature Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(skpatternfeature)
+            If Runtime.InteropServices.Marshal.IsComObject(skpatternfeature) Then Runtime.InteropServices.Marshal.ReleaseComObject(skpatternfeature)
             skpatternfeature = Nothing
         End If
 
         If Not namePlaneVorneBody Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(namePlaneVorneBody)
+            If Runtime.InteropServices.Marshal.IsComObject(namePlaneVorneBody) Then Runtime.InteropServices.Marshal.ReleaseComObject(namePlaneVorneBody)
             namePlaneVorneBody = Nothing
         End If
 
         If Not skpatternfeatureHinten Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(skpatternfeatureHinten)
+            If Runtime.InteropServices.Marshal.IsComObject(skpatternfeatureHinten) Then Runtime.InteropServices.Marshal.ReleaseComObject(skpatternfeatureHinten)
             skpatternfeatureHinten = Nothing
         End If
 
         If Not namePlaneHintenBody Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(namePlaneHintenBody)
+            If Runtime.InteropServices.Marshal.IsComObject(namePlaneHintenBody) Then Runtime.InteropServices.Marshal.ReleaseComObject(namePlaneHintenBody)
             namePlaneHintenBody = Nothing
         End If
 
         If Not myPattern Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(myPattern)
+            If Runtime.InteropServices.Marshal.IsComObject(myPattern) Then Runtime.InteropServices.Marshal.ReleaseComObject(myPattern)
             myPattern = Nothing
         End If
 
         If Not myfmr Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(myfmr)
+            If Runtime.InteropServices.Marshal.IsComObject(myfmr) Then Runtime.InteropServices.Marshal.ReleaseComObject(myfmr)
             myfmr = Nothing
         End If
 
         If Not circlesketch Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(circlesketch)
+            If Runtime.InteropServices.Marshal.IsComObject(circlesketch) Then Runtime.InteropServices.Marshal.ReleaseComObject(circlesketch)
             circlesketch = Nothing
         End If
 
         If Not lastsketch Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(lastsketch)
+            If Runtime.InteropServices.Marshal.IsComObject(lastsketch) Then Runtime.InteropServices.Marshal.ReleaseComObject(lastsketch)
             lastsketch = Nothing
         End If
 
         If Not thisBody Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(thisBody)
+            If Runtime.InteropServices.Marshal.IsComObject(thisBody) Then Runtime.InteropServices.Marshal.ReleaseComObject(thisBody)
             thisBody = Nothing
         End If
 
         If Not patternfeaturedefinition Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(patternfeaturedefinition)
+            If Runtime.InteropServices.Marshal.IsComObject(patternfeaturedefinition) Then Runtime.InteropServices.Marshal.ReleaseComObject(patternfeaturedefinition)
             patternfeaturedefinition = Nothing
         End If
 
         If Not spiralFeature Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(spiralFeature)
+            If Runtime.InteropServices.Marshal.IsComObject(spiralFeature) Then Runtime.InteropServices.Marshal.ReleaseComObject(spiralFeature)
             spiralFeature = Nothing
         End If
 
         If Not milline Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(milline)
+            If Runtime.InteropServices.Marshal.IsComObject(milline) Then Runtime.InteropServices.Marshal.ReleaseComObject(milline)
             milline = Nothing
         End If
 
         If Not bodies Is Nothing Then
             For myIndex As Integer = 0 To bodies.Length - 1
                 If Not bodies(myIndex) Is Nothing Then
-                    Runtime.InteropServices.Marshal.ReleaseComObject(bodies(myIndex))
+                    If Runtime.InteropServices.Marshal.IsComObject(bodies(myIndex)) Then Runtime.InteropServices.Marshal.ReleaseComObject(bodies(myIndex))
                     bodies(myIndex) = Nothing
                 End If
             Next
@@ -2098,7 +2098,7 @@ Partial Module SW
         If Not refplane Is Nothing Then
             For myIndex As Integer = 0 To refplane.Length - 1
                 If Not refplane(myIndex) Is Nothing Then
-                    Runtime.InteropServices.Marshal.ReleaseComObject(refplane(myIndex))
+                    If Runtime.InteropServices.Marshal.IsComObject(refplane(myIndex)) Then Runtime.InteropServices.Marshal.ReleaseComObject(refplane(myIndex))
                     refplane(myIndex) = Nothing
                 End If
             Next
@@ -2107,7 +2107,7 @@ Partial Module SW
         If Not sketchsegments Is Nothing Then
             For myIndex As Integer = 0 To sketchsegments.Length - 1
                 If Not sketchsegments(myIndex) Is Nothing Then
-                    Runtime.InteropServices.Marshal.ReleaseComObject(sketchsegments(myIndex))
+                    If Runtime.InteropServices.Marshal.IsComObject(sketchsegments(myIndex)) Then Runtime.InteropServices.Marshal.ReleaseComObject(sketchsegments(myIndex))
                     sketchsegments(myIndex) = Nothing
                 End If
             Next
@@ -2116,7 +2116,7 @@ Partial Module SW
         If Not faceArray Is Nothing Then
             For myIndex As Integer = 0 To faceArray.Length - 1
                 If Not faceArray(myIndex) Is Nothing Then
-                    Runtime.InteropServices.Marshal.ReleaseComObject(faceArray(myIndex))
+                    If Runtime.InteropServices.Marshal.IsComObject(faceArray(myIndex)) Then Runtime.InteropServices.Marshal.ReleaseComObject(faceArray(myIndex))
                     faceArray(myIndex) = Nothing
                 End If
             Next
@@ -2125,7 +2125,7 @@ Partial Module SW
         If Not sketchSegmentArray Is Nothing Then
             For myIndex As Integer = 0 To sketchSegmentArray.Length - 1
                 If Not sketchSegmentArray(myIndex) Is Nothing Then
-                    Runtime.InteropServices.Marshal.ReleaseComObject(sketchSegmentArray(myIndex))
+                    If Runtime.InteropServices.Marshal.IsComObject(sketchSegmentArray(myIndex)) Then Runtime.InteropServices.Marshal.ReleaseComObject(sketchSegmentArray(myIndex))
                     sketchSegmentArray(myIndex) = Nothing
                 End If
             Next

@@ -134,11 +134,11 @@ FEHLER:
             setpreftoggle()
         End Try
         If Not Model Is Nothing Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(Model)
+            If System.Runtime.InteropServices.Marshal.IsComObject(Model) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(Model)
             Model = Nothing
         End If
         If Not drawing Is Nothing Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(drawing)
+            If System.Runtime.InteropServices.Marshal.IsComObject(drawing) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(drawing)
             drawing = Nothing
         End If
     End Sub

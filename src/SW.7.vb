@@ -244,64 +244,64 @@ Partial Module SW
 
         ' Only the object each variable holds at this point is released.
         If Not feat Is Nothing Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(feat)
+            If System.Runtime.InteropServices.Marshal.IsComObject(feat) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(feat)
             feat = Nothing
         End If
 
         If Not selmgr Is Nothing Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(selmgr)
+            If System.Runtime.InteropServices.Marshal.IsComObject(selmgr) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(selmgr)
             selmgr = Nothing
         End If
 
         If Not selData Is Nothing Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(selData)
+            If System.Runtime.InteropServices.Marshal.IsComObject(selData) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(selData)
             selData = Nothing
         End If
 
         If Not modExt Is Nothing Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(modExt)
+            If System.Runtime.InteropServices.Marshal.IsComObject(modExt) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(modExt)
             modExt = Nothing
         End If
 
         If Not subFeat Is Nothing Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(subFeat)
+            If System.Runtime.InteropServices.Marshal.IsComObject(subFeat) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(subFeat)
             subFeat = Nothing
         End If
 
         If Not skt Is Nothing Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(skt)
+            If System.Runtime.InteropServices.Marshal.IsComObject(skt) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(skt)
             skt = Nothing
         End If
 
         If Not dispDim Is Nothing Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(dispDim)
+            If System.Runtime.InteropServices.Marshal.IsComObject(dispDim) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(dispDim)
             dispDim = Nothing
         End If
 
         If Not dimen Is Nothing Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(dimen)
+            If System.Runtime.InteropServices.Marshal.IsComObject(dimen) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(dimen)
             dimen = Nothing
         End If
 
         If Not helixData Is Nothing Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(helixData)
+            If System.Runtime.InteropServices.Marshal.IsComObject(helixData) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(helixData)
             helixData = Nothing
         End If
 
         If Not refPlane Is Nothing Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(refPlane)
+            If System.Runtime.InteropServices.Marshal.IsComObject(refPlane) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(refPlane)
             refPlane = Nothing
         End If
 
         If Not swRefPlane Is Nothing Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(swRefPlane)
+            If System.Runtime.InteropServices.Marshal.IsComObject(swRefPlane) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(swRefPlane)
             swRefPlane = Nothing
         End If
 
         If Not skSeg Is Nothing Then
             For count = 0 To skSeg.Length - 1
                 If Not skSeg(count) Is Nothing Then
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(skSeg(count))
+                    If System.Runtime.InteropServices.Marshal.IsComObject(skSeg(count)) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(skSeg(count))
                     skSeg(count) = Nothing
                 End If
             Next

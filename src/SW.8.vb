@@ -13,7 +13,7 @@ Imports System.Xml
 
 Partial Module SW
 
-    Public Sub saveLinienXMLtoCAD(ByRef SWPart As SldWorks.ModelDoc2, ByRef swFeat As Object, ByRef objXML As Xml.XmlDocument)
+    Public Sub saveLinienXMLtoCAD(ByRef SWPart As SldWorks.ModelDoc2, ByRef swFeat As Object, ByRef objXML As System.Xml.XmlDocument)
         Dim error_ As Boolean
         Dim myAttributeDef As Object
         Dim Argument_Att As String
@@ -95,24 +95,24 @@ Partial Module SW
 
         ' Release each COM reference taken here, and only when it was obtained.
         If Not (vTmpArray Is Nothing) Then
-            Marshal.ReleaseComObject(vTmpArray)
+            If Marshal.IsComObject(vTmpArray) Then Marshal.ReleaseComObject(vTmpArray)
             vTmpArray = Nothing
         End If
         If Not (attVal Is Nothing) Then
-            Marshal.ReleaseComObject(attVal)
+            If Marshal.IsComObject(attVal) Then Marshal.ReleaseComObject(attVal)
             attVal = Nothing
         End If
         If Not (swParameter Is Nothing) Then
-            Marshal.ReleaseComObject(swParameter)
+            If Marshal.IsComObject(swParameter) Then Marshal.ReleaseComObject(swParameter)
             swParameter = Nothing
         End If
         If Not (swSelMgr Is Nothing) Then
-            Marshal.ReleaseComObject(swSelMgr)
+            If Marshal.IsComObject(swSelMgr) Then Marshal.ReleaseComObject(swSelMgr)
             swSelMgr = Nothing
         End If
     End Sub
 
-    Public Sub makeBohrung(ByRef part As SldWorks.ModelDoc2, ByRef Ebene1 As String, ByRef xmlDoc As Xml.XmlDocument)
+    Public Sub makeBohrung(ByRef part As SldWorks.ModelDoc2, ByRef Ebene1 As String, ByRef xmlDoc As System.Xml.XmlDocument)
 
         Dim myCallout As SldWorks.Callout
         Dim HasHollowSegments As Boolean
@@ -179,27 +179,27 @@ Partial Module SW
         End If
 
         If Not swModelDocExt Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(swModelDocExt)
+            If Runtime.InteropServices.Marshal.IsComObject(swModelDocExt) Then Runtime.InteropServices.Marshal.ReleaseComObject(swModelDocExt)
             swModelDocExt = Nothing
         End If
 
         If Not (myCallout Is Nothing) Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(myCallout)
+            If Runtime.InteropServices.Marshal.IsComObject(myCallout) Then Runtime.InteropServices.Marshal.ReleaseComObject(myCallout)
             myCallout = Nothing
         End If
 
         If Not myCallData Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(myCallData)
+            If Runtime.InteropServices.Marshal.IsComObject(myCallData) Then Runtime.InteropServices.Marshal.ReleaseComObject(myCallData)
             myCallData = Nothing
         End If
 
         If Not swSelMgr Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(swSelMgr)
+            If Runtime.InteropServices.Marshal.IsComObject(swSelMgr) Then Runtime.InteropServices.Marshal.ReleaseComObject(swSelMgr)
             swSelMgr = Nothing
         End If
 
         If Not sketchline Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(sketchline)
+            If Runtime.InteropServices.Marshal.IsComObject(sketchline) Then Runtime.InteropServices.Marshal.ReleaseComObject(sketchline)
             sketchline = Nothing
         End If
 

@@ -364,41 +364,41 @@ Partial Module SW
         ' Zuweisungen aufheben
 
         If Not swModel Is Nothing Then
-            ReleaseComObject(swModel)
+            If IsComObject(swModel) Then ReleaseComObject(swModel)
             swModel = Nothing
         End If
         If Not swSketchMgr Is Nothing Then
-            ReleaseComObject(swSketchMgr)
+            If IsComObject(swSketchMgr) Then ReleaseComObject(swSketchMgr)
             swSketchMgr = Nothing
         End If
         If Not swDocE Is Nothing Then
-            ReleaseComObject(swDocE)
+            If IsComObject(swDocE) Then ReleaseComObject(swDocE)
             swDocE = Nothing
         End If
         If Not swFeat Is Nothing Then
-            ReleaseComObject(swFeat)
+            If IsComObject(swFeat) Then ReleaseComObject(swFeat)
             swFeat = Nothing
         End If
         If Not swSelMgr Is Nothing Then
-            ReleaseComObject(swSelMgr)
+            If IsComObject(swSelMgr) Then ReleaseComObject(swSelMgr)
             swSelMgr = Nothing
         End If
         If Not SelData Is Nothing Then
-            ReleaseComObject(SelData)
+            If IsComObject(SelData) Then ReleaseComObject(SelData)
             SelData = Nothing
         End If
         If Not swCallout Is Nothing Then
-            ReleaseComObject(swCallout)
+            If IsComObject(swCallout) Then ReleaseComObject(swCallout)
             swCallout = Nothing
         End If
         If Not swLine Is Nothing Then
-            ReleaseComObject(swLine)
+            If IsComObject(swLine) Then ReleaseComObject(swLine)
             swLine = Nothing
         End If
         If Not refPlanes Is Nothing Then
             For iPlane As Integer = 0 To refPlanes.Length - 1
                 If Not refPlanes(iPlane) Is Nothing Then
-                    ReleaseComObject(refPlanes(iPlane))
+                    If IsComObject(refPlanes(iPlane)) Then ReleaseComObject(refPlanes(iPlane))
                     refPlanes(iPlane) = Nothing
                 End If
             Next iPlane

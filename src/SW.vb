@@ -232,44 +232,44 @@ Partial Module SW
         If Not swNote Is Nothing Then
             ' Each COM reference is released once and set to Nothing, so a later check sees it as
             ' already released.
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(swNote)
+            If System.Runtime.InteropServices.Marshal.IsComObject(swNote) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(swNote)
             swNote = Nothing
 
         End If
 
         If Not swSelMgr Is Nothing Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(swSelMgr)
+            If System.Runtime.InteropServices.Marshal.IsComObject(swSelMgr) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(swSelMgr)
             swSelMgr = Nothing
 
         End If
 
         If Not selobj Is Nothing Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(selobj)
+            If System.Runtime.InteropServices.Marshal.IsComObject(selobj) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(selobj)
             selobj = Nothing
         End If
 
         If Not swTextFormat Is Nothing Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(swTextFormat)
+            If System.Runtime.InteropServices.Marshal.IsComObject(swTextFormat) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(swTextFormat)
             swTextFormat = Nothing
 
         End If
 
 
         If Not swAnnotation Is Nothing Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(swAnnotation)
+            If System.Runtime.InteropServices.Marshal.IsComObject(swAnnotation) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(swAnnotation)
             swAnnotation = Nothing
 
         End If
 
         If Not swModelDocExt Is Nothing Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(swModelDocExt)
+            If System.Runtime.InteropServices.Marshal.IsComObject(swModelDocExt) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(swModelDocExt)
             swModelDocExt = Nothing
 
         End If
 
 
         If Not Callout Is Nothing Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(Callout)
+            If System.Runtime.InteropServices.Marshal.IsComObject(Callout) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(Callout)
             Callout = Nothing
 
 
@@ -346,7 +346,7 @@ Partial Module SW
     ''' Adds a new attribute instance on swFeat for all configurations and stores the whole XML
     ''' document as one string parameter.
     ''' </summary>
-    Public Sub savedatatoCAD(ByRef SWPart As SldWorks.ModelDoc2, ByRef swFeat As Object, ByRef objXML As Xml.XmlDocument)
+    Public Sub savedatatoCAD(ByRef SWPart As SldWorks.ModelDoc2, ByRef swFeat As Object, ByRef objXML As System.Xml.XmlDocument)
 
         Dim swAttr As Object = Nothing
         Dim attname, attvalue As String
@@ -431,7 +431,7 @@ Partial Module SW
 
         If Not ent Is Nothing Then
 
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(ent)
+            If System.Runtime.InteropServices.Marshal.IsComObject(ent) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(ent)
 
             ent = Nothing
 
@@ -440,7 +440,7 @@ Partial Module SW
 
         If Not theFeat Is Nothing Then
 
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(theFeat)
+            If System.Runtime.InteropServices.Marshal.IsComObject(theFeat) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(theFeat)
 
             theFeat = Nothing
 
@@ -450,7 +450,7 @@ Partial Module SW
         If Not myParameter Is Nothing Then
 
 
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(myParameter)
+            If System.Runtime.InteropServices.Marshal.IsComObject(myParameter) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(myParameter)
 
             myParameter = Nothing
 
@@ -458,7 +458,7 @@ Partial Module SW
 
         If Not swSelMgr Is Nothing Then
 
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(swSelMgr)
+            If System.Runtime.InteropServices.Marshal.IsComObject(swSelMgr) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(swSelMgr)
 
             swSelMgr = Nothing
         End If

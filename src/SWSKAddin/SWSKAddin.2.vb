@@ -13,6 +13,84 @@ Namespace SWSKAddin
 
 
         ''' <summary>
+        ''' Menüeinträge in ihrer Reihenfolge: jeder Name ist die Methode, die der Eintrag aufruft, und
+        ''' mit "mnu_" davor der Schlüssel seines Textes. "" ist ein Trennstrich.
+        ''' </summary>
+        Private Shared ReadOnly menuItems() As String = {
+            "MnuShaft", "MnuShaftDimension", "MnuSpurGearPair", "MnuPlanetaryGearTrain", "MnuGearTrain3", "MnuGearTrain4",
+            "MnuExternalGear", "MnuInternalGear", "MnuGearRack", "Mnu_BevelGearStraight", "Mnu_BevelGearSpiral",
+            "MnuInvoluteSplines", "MnuSerratedShaft", "MnuSplinedShaft", "MnuFeatherKey", "MnuFitCalculcation",
+            "MnuInterferenceFit", "MnuClampConnection", "MnuCompressionSpring", "MnuExtensionSpring", "MnuBoltDim",
+            "Mnubolt", "MnuPinbolt", "MnuTimingbelt", "MnuRollerBearings", "MnuHardnessConversion", "",
+            "MnuPartShaft", "MnuPartSpurgear1", "MnuPartSpurgear2", "MnuPartSpurgear3", "MnuPartSpurgear4",
+            "MnuPartExternalGear", "MnuPartInternalGear", "MnuPartGearRack1", "MnuPartGearRack2", "MnuPartBevelgear1",
+            "MnuPartBevelgear2", "mnuZahnwelle1", "mnuZahnwelle2", "mnuKerb1", "mnuKerb2", "mnuProfil1", "mnuProfil2", "",
+            "mnuprodatRad1", "mnuprodatRad2", "mnuprodatRad3", "mnuprodatRad4", "mnuprodatExternalGear",
+            "mnuprodatInternalGear", "mnuprodatGearRackPinion", "mnuprodatGearRack", "mnuprodatKegelrad1",
+            "mnuprodatKegelrad2", "mnuprodatZahnwelle1", "mnuprodatZahnwelle2", "",
+            "mnuprodatRadAnsicht1", "mnuprodatRadAnsicht2", "mnuprodatRadAnsicht3", "mnuprodatRadAnsicht4",
+            "mnuprodatExternalGearAnsicht", "mnuprodatInternalGearAnsicht", "mnuprodatGearRackPinionAnsicht",
+            "mnuprodatGearRackAnsicht", "mnuprodatKegelradAnsicht1", "mnuprodatKegelradAnsicht2",
+            "mnuprodatZahnwelleAnsicht1", "mnuprodatZahnwelleAnsicht2", "",
+            "SetLanguageD", "SetLanguageE", "MnuUserdata", "MnuOptions", "Mnu_eAOnlineHelp", "MnuAbout", "Ende"}
+
+        ''' <summary>
+        ''' This connects the add-in: it keeps the application and the cookie, loads the settings and
+        ''' the language and adds the menu for the four document types. The items that read a
+        ''' drawing view are disabled outside drawings.
+        ''' </summary>
+        Public Function ConnectToSW(ByVal ThisSW As Object, ByVal Cookie As Integer) As Boolean Implements SwAddin.ConnectToSW
+            Dim menuTitle As String
+            Dim menuText As String
+            Dim updateCallback As String
+            Dim docTypes() As Integer = {swDocumentTypes_e.swDocNONE, swDocumentTypes_e.swDocPART, swDocumentTypes_e.swDocASSEMBLY, swDocumentTypes_e.swDocDRAWING}
+
+            iSwApp = ThisSW
+            SW.SWApp = iSwApp
+            addinID = Cookie
+            SW.sldwversion = CShort(iSwApp.RevisionNumber().Split("."c)(0))
+            iSwApp.SetAddinCallbackInfo(0, Me, addinID)
+
+            LoadSettings()
+            Call XML.SetLanguage(activeLang)
+            ' The same branding test as RegisterFunction.
+            If System.IO.File.Exists(addinFolder() & "\MISATROConnect.dll") Then
+                msgboxHeadline = "MISATRO"
+            Else
+                msgboxHeadline = "eAssistant"
+            End If
+
+            ' DisconnectFromSW removes the menu by this title.
+            If (tbkVersion) Then
+                menuTitle = lang.getText("title_TBK")
+            Else
+                menuTitle = lang.getText("title_SK")
+            End If
+
+            For Each docType As Integer In docTypes
+                iSwApp.AddMenu(docType, menuTitle, -1)
+                For position As Integer = 0 To menuItems.Length - 1
+                    If menuItems(position) = "" Then
+                        iSwApp.AddMenuItem2(docType, addinID, "@" & menuTitle, position, "mnuSep", "", "")
+                    Else
+                        menuText = lang.getText("mnu_" & menuItems(position))
+                        If menuItems(position) = "SetLanguageD" Then
+                            updateCallback = "LangGermanUpdate"
+                        ElseIf menuItems(position) = "SetLanguageE" Then
+                            updateCallback = "LangEnglishUpdate"
+                        ElseIf menuItems(position).EndsWith("Ansicht") And docType <> swDocumentTypes_e.swDocDRAWING Then
+                            updateCallback = "MnuDisabled"
+                        Else
+                            updateCallback = ""
+                        End If
+                        iSwApp.AddMenuItem2(docType, addinID, menuText & "@" & menuTitle, position, menuItems(position), updateCallback, menuText)
+                    End If
+                Next
+            Next
+            Return True
+        End Function
+
+        ''' <summary>
         ''' This tears down the add-in. It removes the menus, drops the application references and
         ''' forces a collection, then always returns True.
         ''' </summary>
@@ -45,7 +123,7 @@ Namespace SWSKAddin
             If SwApp IsNot Nothing Then
                 ' ReleaseComObject is guarded because it throws on Nothing. Releasing before
                 ' GC.Collect lets the collection free the wrapper in the same pass.
-                Marshal.ReleaseComObject(SwApp)
+                If Marshal.IsComObject(SwApp) Then Marshal.ReleaseComObject(SwApp)
                 SwApp = Nothing
             End If
             GC.Collect()
@@ -109,7 +187,6 @@ Namespace SWSKAddin
         Public Sub Ende()
             On Error Resume Next
 
-            Dim app As WindowsFormsApplicationBase = Nothing 'Application 
             Dim frm As Form
             Dim formColl As FormCollection
             Dim myEnum As IEnumerator
@@ -117,12 +194,13 @@ Namespace SWSKAddin
             'Dateimodulen freigeben
             '********************************
 
-            formColl = app.OpenForms
-            myEnum = formColl.GetEnumerator
+            formColl = Application.OpenForms
+            ' A copy, since every Close takes the form out of the collection.
+            myEnum = New ArrayList(formColl).GetEnumerator
 
             While myEnum.MoveNext
                 frm = myEnum.Current
-                frm.Close()
+                If frm.GetType.Assembly Is GetType(SWSKAddin).Assembly Then frm.Close()
             End While
         End Sub
 

@@ -3,7 +3,7 @@ Imports System.Runtime.InteropServices
 
 Namespace SWSKAddin
 Partial Public Class SWSKAddin
-    Inherits SWPublished.SwAddin
+    Implements SWPublished.SwAddin
 
 
 

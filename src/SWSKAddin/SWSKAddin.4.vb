@@ -3,7 +3,7 @@ Imports SWPublished
 
 Namespace SWSKAddin
 Partial Public Class SWSKAddin
-    Inherits SwAddin
+    Implements SwAddin
 
     Sub mnuprodatRadAnsicht2()
         Dim name As String

@@ -9,7 +9,7 @@ Namespace SWSKAddin
     ''' <summary><para>The COM registration class.</para></summary>
     <Guid("B99B48C7-F8FF-400e-B874-AC0C5C83DF8A")> _
     Partial Public Class SWSKAddin
-        Inherits SwAddin
+        Implements SwAddin
 
 
 #Region "Add-in now has access to the SolidWorks application"
