@@ -131,6 +131,7 @@ FEHLER:
 
             End If
         Catch ex As Exception
+        Finally
             setpreftoggle()
         End Try
         If Not Model Is Nothing Then

@@ -133,10 +133,10 @@ Partial Module SW
 
                         End If
 
-                        ' Exit Sub leaves here without running the release calls below.
+                        ' Goes on at the clean-up below, which also switches AddToDB off again.
                         drawing.ClearSelection2(True)
 
-                        Exit Sub
+                        GoTo aufraeumen
 
 
                     End If
@@ -216,6 +216,7 @@ Partial Module SW
 
         End If
 
+aufraeumen:
         drawing.ClearSelection2(True)
 
         If Val(sldwversion) < 16 Then
