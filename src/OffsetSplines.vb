@@ -26,7 +26,7 @@ Module OffsetSplines
         If radiusB = 0 Then
             winkel = 0
         Else
-            winkel = Math.Asin(point.X / point.y)
+            winkel = Math.Asin(point.X / 1000 / radiusB)
         End If
 
         Dim radius As Double
