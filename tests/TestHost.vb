@@ -34,6 +34,7 @@ Public Module TestHost
         Allgemeines.calcfile = Path.Combine(folder, "result.xml")
         Allgemeines.licenceFolder = Path.Combine(folder, "licence")
         Allgemeines.useToothCount = False
+        Allgemeines.connectionType = 0
         Allgemeines.nodecimalplaces = 3
         answers.Clear()
         Dialogs.Clear()
