@@ -41,6 +41,9 @@ Public Class StartTests
         For Each item As String In {"MnuShaft", "MnuPartShaft", "mnuprodatRad1", "mnuprodatKegelradAnsicht2", "MnuUserdata", "Ende"}
             Assert.Contains(item, menus)
         Next
+        ' The items that read a drawing view are disabled (state 0) outside drawings.
+        Assert.Contains("callback=mnuprodatRadAnsicht1 state=0", menus.Substring(0, menus.IndexOf("menu drawing")))
+        Assert.DoesNotContain("state=0", menus.Substring(menus.IndexOf("menu drawing")))
         Assert.Equal("eAssistant", Allgemeines.msgboxHeadline)
         Assert.Equal(26, SW.sldwversion)
 

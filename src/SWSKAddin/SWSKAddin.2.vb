@@ -78,7 +78,7 @@ Namespace SWSKAddin
                             updateCallback = "LangGermanUpdate"
                         ElseIf menuItems(position) = "SetLanguageE" Then
                             updateCallback = "LangEnglishUpdate"
-                        ElseIf menuItems(position).EndsWith("Ansicht") And docType <> swDocumentTypes_e.swDocDRAWING Then
+                        ElseIf menuItems(position).Contains("Ansicht") And docType <> swDocumentTypes_e.swDocDRAWING Then
                             updateCallback = "MnuDisabled"
                         Else
                             updateCallback = ""
