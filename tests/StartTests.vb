@@ -84,12 +84,15 @@ Public Class StartTests
     <Fact>
     Public Sub EveryLicensedItemRefusesWithoutALicence()
         Dim addin = TestHost.Start()
-        File.WriteAllText(Allgemeines.calcfile, "<Calculation type=""GearTrain3""/>")
-        For Each item As String In licensedItems
-            Dialogs.Clear()
-            CallByName(addin, item, CallType.Method)
-            Assert.Contains("Für dieses Modul liegt keine gültige Lizenz vor.", Dialogs.Single())
-            Assert.Contains("Bitte wenden Sie sich an den Support.", Dialogs.Single())
+        ' Two types, as the gear items branch on the type and each branch has its own check.
+        For Each typ As String In {"GearTrain3", "PlanetaryGearTrain"}
+            File.WriteAllText(Allgemeines.calcfile, "<Calculation type=""" & typ & """/>")
+            For Each item As String In licensedItems
+                Dialogs.Clear()
+                CallByName(addin, item, CallType.Method)
+                Assert.Contains("Für dieses Modul liegt keine gültige Lizenz vor.", Dialogs.Single())
+                Assert.Contains("Bitte wenden Sie sich an den Support.", Dialogs.Single())
+            Next
         Next
         Assert.Null(App.ActiveDoc)
     End Sub

@@ -962,6 +962,11 @@ Namespace SWSKAddin
                     Else
                         MsgBox(readErrorText, , msgboxHeadline)
                     End If
+                Else
+                    If (fileError = False) Then
+                        MsgBox(lang.getText("txt_lizenz_ungueltig") & vbNewLine & lang.getText("txt_lizenz_support"), , msgboxHeadline)
+                    End If
+                    Exit Sub
                 End If
 
             ElseIf GetCalcType.Equals("GearTrain3") Then
