@@ -185,24 +185,29 @@ Public Class GearTests
     End Sub
 
     <Fact>
-    Public Sub DatumPlaneStraightWithRunOutAtTheStart()
+    Public Sub DatumPlaneStraightWithRunOutAtBothEnds()
         TestHost.Start()
         blank("Front Plane", "Top Plane", "Right Plane")
-        Answer(runOut("12", "5", ""))
+        Answer(runOut("12", "5", "4"))
         Dim dump As String = build("gear_external_spur.xml", "ExternalGear", 0)
 
         Assert.Equal(lang.getText("offset_title") & ": frmOffset", Dialogs.Single())
         Assert.False(SW.bfrmOffset)
         Assert.Contains("ref=Front Plane distance=0.005", feature(dump, "Plane1"))
+        ' the end plane is measured from the selected plane too, not from the start plane
+        Assert.Contains("ref=Front Plane distance=-0.024", feature(dump, "Plane2"))
         ' the cut runs b + auslauf2 forward and auslauf1 back
-        Assert.Contains("sd=False flip=False dir=False end1=0 end2=0 depth1=0.02 depth2=0.005", feature(dump, "Cut-Extrude1"))
+        Assert.Contains("sd=False flip=False dir=False end1=0 end2=0 depth1=0.024 depth2=0.005", feature(dump, "Cut-Extrude1"))
         ' run-out: the gap on Plane1 revolved a quarter turn about a line one cutter radius
         ' (12 mm) above the root's middle (21.5 mm)
         Assert.Contains("line (-0.012,0.0335,0){sgFIXED}-(0.012,0.0335,0){sgFIXED} construction", feature(dump, "Sketch3"))
         Assert.Contains("plane=Plane1", feature(dump, "Sketch3"))
         Assert.Contains("angle=1.570796 reverse=True", feature(dump, "Cut-Revolve1"))
+        Assert.Contains("plane=Plane2", feature(dump, "Sketch4"))
+        Assert.Contains("angle=1.570796 reverse=False", feature(dump, "Cut-Revolve2"))
         Assert.Contains("seeds=Cut-Revolve1 axis=Axis1 count=24", feature(dump, "CirPattern1"))
-        Assert.Contains("seeds=Cut-Extrude1 axis=Axis1 count=24", feature(dump, "CirPattern2"))
+        Assert.Contains("seeds=Cut-Revolve2 axis=Axis1 count=24", feature(dump, "CirPattern2"))
+        Assert.Contains("seeds=Cut-Extrude1 axis=Axis1 count=24", feature(dump, "CirPattern3"))
     End Sub
 
     <Fact>

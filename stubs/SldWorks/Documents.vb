@@ -367,7 +367,7 @@ Namespace SldWorks
         End Function
 
         ''' <summary>A plane parallel to the first selected plane or planar face at a distance along its normal;
-        ''' Nothing when neither is selected.</summary>
+        ''' Nothing when neither is selected. As in the host, the new plane is not selected and the selection stays.</summary>
         Private Function NewPlane(dist As Double) As RefPlane
             Dim o As Double() = Nothing, x As Double() = Nothing, y As Double() = Nothing, n As Double() = Nothing
             Dim ref = Sel.Items.Select(Function(i) i.Obj).FirstOrDefault(Function(e) Geo.PlaneOf(e, o, x, y, n))
@@ -376,7 +376,8 @@ Namespace SldWorks
             Dim pl As New RefPlane(Me, NextName("Plane"), Vec.Add(o, Vec.Mul(n, dist)), x, y, n)
             pl.SetArg("ref", If(TypeOf ref Is Face2, DirectCast(ref, Face2).FaceName, NameOf_(ref)))
             pl.SetArg("distance", dist)
-            Return AddFeature(pl)
+            Features.Add(pl)
+            Return pl
         End Function
 
         ''' <summary>A plane parallel to the selected plane or planar face at a distance (Flip: the other side).</summary>
@@ -384,7 +385,7 @@ Namespace SldWorks
             Return NewPlane(If(FlipDir, -Val, Val))
         End Function
 
-        ''' <summary>A plane through the three selected sketch points.</summary>
+        ''' <summary>A plane through the three selected sketch points, which stay selected.</summary>
         Public Function CreatePlaneThru3Points3(ThruPoints As Boolean) As RefPlane
             Dim pts = Sel.OfKind(Of SketchPoint)()
             If pts.Count <> 3 Then Return Nothing
@@ -395,7 +396,8 @@ Namespace SldWorks
             Dim x = Vec.Unit(Vec.Subtr(p2, p1))
             Dim pl As New RefPlane(Me, NextName("Plane"), p1, x, Vec.Cross(n, x), n)
             pl.SetArg("points", String.Join(" ", {p1, p2, p3}.Select(Function(p) Fmt.Pt(p))))
-            Return AddFeature(pl)
+            Features.Add(pl)
+            Return pl
         End Function
 
         Friend Function InsertRefPlaneAtDistance(distance As Double) As RefPlane
