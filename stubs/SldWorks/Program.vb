@@ -12,7 +12,8 @@
 '   select <name> <type>    selects as a click in the tree or on a view (type as SelectByID2: PLANE, SKETCH,
 '   select+ <name> <type>   BODYFEATURE, AXIS, DRAWINGVIEW, NOTE (name@sheet), FACE (Face<n>@<feature>: a boss
 '                           extrusion's start face 1, end face 2, cylinders 3...)); select+ adds to the selection
-'   click <x> <y>           a click on the active drawing's sheet at (x, y) m: pick point + NewSelectionNotify
+'   click <x> <y>           a click on the active drawing's sheet at (x, y) m: pick point + NewSelectionNotify;
+'                           a job waiting for it runs to its end before the next command
 '   print                   the active document's Dump() (and "status=<text>" while the status bar shows a prompt)
 '   answer <button text>    presses that button on the open dialog (MsgBox or add-in form); prints the dialog's
 '                           caption and, for a MsgBox, its message
@@ -142,7 +143,8 @@ Namespace SldWorks
         Private ReadOnly commandDone As New AutoResetEvent(False)
 
         ''' <summary>Posts one command at a time: the next when the previous one has finished, or after 500 ms when
-        ''' it is still running (then it waits in a dialog or a message loop, which runs the next command).</summary>
+        ''' it is still running (then it waits in a dialog or a message loop, which runs the next command); after a
+        ''' click, when the job that waited for it has finished, or after 10 s.</summary>
         Private Sub ReadCommands()
             Dim line As String = Console.ReadLine()
             While line IsNot Nothing
@@ -151,7 +153,7 @@ Namespace SldWorks
                     Dim id = Interlocked.Increment(lastPosted)
                     commandDone.Reset()
                     ui.BeginInvoke(New Action(Sub() Execute(cmd, id)))
-                    commandDone.WaitOne(500)
+                    commandDone.WaitOne(If(cmd.StartsWith("click", StringComparison.OrdinalIgnoreCase), 10000, 500))
                 End If
                 line = Console.ReadLine()
             End While
@@ -176,6 +178,9 @@ Namespace SldWorks
         ''' <summary>How many commands are running (more than one when a command runs inside another's message loop).</summary>
         Private depth As Integer
 
+        ''' <summary>A click that ran inside a waiting job's message loop: finished when that job is.</summary>
+        Private clickId As Integer
+
         Private Sub Execute(cmd As String, id As Integer)
             If quitting Then Return
             Console.WriteLine("> " & cmd)
@@ -191,7 +196,19 @@ Namespace SldWorks
                     Case "newdrawing" : NewDoc(SwConst.swUserPreferenceStringValue_e.swDefaultTemplateDrawing)
                     Case "view" : AddView(rest)
                     Case "select", "select+" : SelectObject(rest, verb = "select+")
-                    Case "click" : Click(rest)
+                    Case "click"
+                        Click(rest)
+                        If depth > 1 Then
+                            ' The waiting loop sees the click only after a window message: a timer tick is one.
+                            clickId = id
+                            Dim tick As New Windows.Forms.Timer With {.Interval = 10}
+                            AddHandler tick.Tick, Sub()
+                                                      tick.Stop()
+                                                      tick.Dispose()
+                                                  End Sub
+                            tick.Start()
+                            Return
+                        End If
                     Case "print" : PrintActive()
                     Case "answer"
                         Answer(rest, 0, id)
@@ -207,6 +224,10 @@ Namespace SldWorks
                 depth -= 1
             End Try
             Finished(id)
+            If depth = 0 AndAlso clickId <> 0 Then
+                Finished(clickId)
+                clickId = 0
+            End If
             ' A quit that ran inside another command's message loop ends the host once that command is done.
             If quitting AndAlso depth = 0 Then Application.ExitThread()
         End Sub
