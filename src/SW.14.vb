@@ -12,17 +12,20 @@ Partial Module SW
     Public Sub swprofil(ByVal typ As Integer, ByVal nr As Integer)
         Dim teil As ClProfil.ClProfilTeil = If(nr = 0, profil.welle, profil.nabe)
         Dim halbwinkel As Double
+        Dim yd As Double
 
         If profil.typ <> typ Then
             MsgBox(readErrorText, MsgBoxStyle.OkOnly, msgboxHeadline)
             Exit Sub
         End If
+        ' The flank passes the point of the reference circle at half the chord e from the y axis.
+        yd = Sqrt((profil.d / 2) ^ 2 - (teil.e / 2) ^ 2)
         If nr = 0 Then
             halbwinkel = profil.flankAngle / 2 * PI / 180
-            hsTeilErzeugen(nr, teil.e / 2, profil.d / 2, Sin(halbwinkel), Cos(halbwinkel))
+            hsTeilErzeugen(nr, teil.e / 2, yd, Sin(halbwinkel), Cos(halbwinkel))
         Else
             halbwinkel = (profil.flankAngle - 360 / profil.z) / 2 * PI / 180
-            hsTeilErzeugen(nr, teil.e / 2, profil.d / 2, -Sin(halbwinkel), Cos(halbwinkel))
+            hsTeilErzeugen(nr, teil.e / 2, yd, -Sin(halbwinkel), Cos(halbwinkel))
         End If
     End Sub
 

@@ -35,11 +35,24 @@ Public Class ProfilTests
         Assert.Matches("feature CirPattern1 \[CirPattern\] seeds=Cut-Extrude1 axis=Axis1 count=" & anzahl & " ", dump)
     End Sub
 
+    ''' <summary>A flank of the gap passes the point of the reference circle d at half the chord e (mm) from the y axis.</summary>
+    Private Shared Sub pruefeFlankeAufD(ByVal part As SldWorks.ModelDoc2, ByVal d As Double, ByVal e As Double)
+        Dim px As Double = e / 2000, py As Double = Math.Sqrt((d / 2) ^ 2 - (e / 2) ^ 2) / 1000
+        Dim abstand As New List(Of Double)
+        For Each m As Text.RegularExpressions.Match In Text.RegularExpressions.Regex.Matches(ShaftTests.block(part.Dump(), "Sketch2"), "line \(([-0-9.]+),([-0-9.]+),0\)[^-(]*-\(([-0-9.]+),([-0-9.]+),0\)")
+            Dim v = Enumerable.Range(1, 4).Select(Function(i) Double.Parse(m.Groups(i).Value, Globalization.CultureInfo.InvariantCulture)).ToArray()
+            abstand.Add(Math.Abs((v(2) - v(0)) * (py - v(1)) - (v(3) - v(1)) * (px - v(0))) / Math.Sqrt((v(2) - v(0)) ^ 2 + (v(3) - v(1)) ^ 2))
+        Next
+        Assert.InRange(abstand.Min(), 0, 0.000002)
+    End Sub
+
     <Fact>
     Public Sub SerratedShaftAndHubOfTwoJoints()
         TestHost.Start()
         pruefeTeil(baueTeil("hsjoint_serrated_1.xml", 1, 0), "0.0159", 4, 0.0146, 28, 1)
+        pruefeFlankeAufD(App.ActiveDoc, 30.5, 1.75)
         pruefeTeil(baueTeil("hsjoint_serrated_1.xml", 1, 1), "0.0148 0.0225", 3, 0.0161, 28, 1)
+        pruefeFlankeAufD(App.ActiveDoc, 30.5, 1.72)
         pruefeTeil(baueTeil("hsjoint_serrated_2.xml", 1, 0), "0.0256", 4, 0.0243, 42, 1)
         pruefeTeil(baueTeil("hsjoint_serrated_2.xml", 1, 1), "0.0245 0.035", 3, 0.0258, 42, 1)
     End Sub
