@@ -74,11 +74,12 @@ Public Class StartTests
         Dim addin = TestHost.Start()
         addin.MnuAbout()
         addin.MnuOptions()
-        Assert.Equal(2, Application.OpenForms.Cast(Of Form).Count(Function(f) f.GetType.Assembly Is GetType(SW).Assembly))
+        addin.MnuUserdata()
+        Assert.Equal(3, Application.OpenForms.Count)
 
         addin.Ende()
         Application.DoEvents()
-        Assert.Equal(0, Application.OpenForms.Cast(Of Form).Count(Function(f) f.GetType.Assembly Is GetType(SW).Assembly))
+        Assert.Equal(0, Application.OpenForms.Count)
     End Sub
 
     <Fact>

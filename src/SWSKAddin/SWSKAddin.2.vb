@@ -13,8 +13,8 @@ Namespace SWSKAddin
 
 
         ''' <summary>
-        ''' Menüeinträge in ihrer Reihenfolge: jeder Name ist die Methode, die der Eintrag aufruft, und
-        ''' mit "mnu_" davor der Schlüssel seines Textes. "" ist ein Trennstrich.
+        ''' The menu items in their order: each name is the method the item calls and, with "mnu_"
+        ''' before it, the key of its text. "" is a separator.
         ''' </summary>
         Private Shared ReadOnly menuItems() As String = {
             "MnuShaft", "MnuShaftDimension", "MnuSpurGearPair", "MnuPlanetaryGearTrain", "MnuGearTrain3", "MnuGearTrain4",
@@ -200,7 +200,7 @@ Namespace SWSKAddin
 
             While myEnum.MoveNext
                 frm = myEnum.Current
-                If frm.GetType.Assembly Is GetType(SWSKAddin).Assembly Then frm.Close()
+                frm.Close()
             End While
         End Sub
 
@@ -309,9 +309,8 @@ Namespace SWSKAddin
             Dim bdata As String = ""
             Dim index As Short = 0
 
-            ' Unlike Mnu_eAOnlineHelp, the shared earegistered flag is set here and not reset
-            ' after OpenModul returns. This module also passes earegistriert as True, as do
-            ' hardness and boltdim.
+            ' OpenModul sets the shared earegistered flag back to False after this start. This
+            ' module also passes earegistriert as True, as do hardness and boltdim.
             earegistered = True
             OpenModul(XMLPath, earegistriert, modulename, bdata, index)
         End Sub

@@ -494,7 +494,7 @@ Partial Public Class SWSKAddin
     End Sub
 
     Sub MnuShaftDimension()
-        ' Nothing here resets the flag, so it stays True after this call.
+        ' OpenModul sets the flag back to False after this start.
         earegistered = True 'lizenzabfrage entfällt
         OpenModul("shaftdim", True, "", "", 0)
     End Sub
