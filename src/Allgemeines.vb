@@ -6,8 +6,8 @@ Imports System.Xml
 #End Region
 
 ''' <summary>
-''' Globale Daten des Add-ins: die Berechnungsdaten der aktuellen Bauteile, die Einstellungen aus
-''' settings.xml und die Optionen.
+''' The add-in's global data: the calculation data of the current parts, the settings from
+''' settings.xml and the options.
 ''' </summary>
 Module Allgemeines
 

@@ -2,10 +2,10 @@ Imports SldWorks
 
 Partial Module SW
     ''' <summary>
-    ''' Zeigt prompt in der Statusleiste und wartet, bis der Anwender auf das Blatt der Zeichnung
-    ''' klickt. Der Klick kommt über das NewSelectionNotify-Ereignis der Zeichnung
-    ''' (newSelectionNotify setzt klickpoint); x und y erhalten den Pickpunkt in Blattkoordinaten
-    ''' (m). Während des Wartens werden die Nachrichten weiter verarbeitet.
+    ''' Shows prompt in the status bar and waits until the user clicks on the drawing's sheet.
+    ''' The click comes through the drawing's NewSelectionNotify event (newSelectionNotify sets
+    ''' klickpoint); x and y get the pick point in sheet coordinates (m). While waiting, the
+    ''' messages are still processed.
     ''' </summary>
     Public Sub getselpoint(ByRef Model As ModelDoc2, ByRef x As Double, ByRef y As Double, ByRef prompt As String)
         Dim swDrawing As DrawingDoc = Nothing
@@ -46,12 +46,12 @@ Partial Module SW
     End Sub
 
     ''' <summary>
-    ''' Schreibt die Herstelldaten-Tabelle des Eigenschaftssatzes type (0 Zahnradpaar und
-    ''' Planetengetriebe, 1 Zahnwelle, 2 Kegelrad, 3 Außen- und Innenrad, 4 Zahnstange, 5 Ritzel zur
-    ''' Zahnstange, 6 Räder der 3-/4-Rad-Getriebe) mit der linken oberen Ecke bei (x, y) auf das
-    ''' aktuelle Blatt. Die Zeilen stehen in tables.xml neben dem Add-in: Text aus lang, Wert aus
-    ''' GetTableData. Jede Zelle ist eine benannte Notiz (makeCnote), ein zweiter Aufruf auf demselben
-    ''' Blatt ändert daher nur die Werte der vorhandenen Tabelle.
+    ''' Writes the production-data table of property set type (0 gear pair and planetary gear,
+    ''' 1 Zahnwelle, 2 bevel gear, 3 external and internal gear, 4 rack, 5 pinion to the rack,
+    ''' 6 gears of the 3-/4-gear trains) with its upper left corner at (x, y) on the current sheet.
+    ''' The rows stand in tables.xml beside the add-in: text from lang, value from GetTableData.
+    ''' Each cell is a named note (makeCnote), so a second call on the same sheet only changes the
+    ''' values of the existing table.
     ''' </summary>
     Public Sub makeTable(ByRef drawing As Object, ByRef x As Double, ByRef y As Double, ByRef type As Integer)
         Dim layout As New System.Xml.XmlDocument()

@@ -9,7 +9,7 @@ Imports System.Xml
 #End Region
 
 ''' <summary>
-''' Lesen der Berechnungsdaten, Sprache und Lizenzprüfung.
+''' Reading the calculation data, the language and the licence check.
 ''' </summary>
 Module XML
 

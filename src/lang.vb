@@ -1,5 +1,5 @@
 ''' <summary>
-''' Texte der aktiven Sprache, von XML.SetLanguage geladen.
+''' The texts of the active language, loaded by XML.SetLanguage.
 ''' </summary>
 Module lang
 
