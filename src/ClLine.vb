@@ -6,8 +6,8 @@ Option Explicit On
 #End Region
 
 ''' <summary>
-''' A 2D line in one of two forms. A vertical line keeps its x position in y, with m and b zero. Any
-''' other line is y = m*x + b, with y left zero.
+''' A 2D line in one of two forms. A vertical line keeps its x position in y, with m and b zero, and
+''' is marked vertical. Any other line is y = m*x + b, with y left zero.
 ''' </summary>
 Public Class ClLine
 
@@ -16,6 +16,7 @@ Public Class ClLine
     Private y As Double = 0
     Private m As Double = 0
     Private b As Double = 0
+    Private vertical As Boolean = False
 
 #End Region
 
@@ -40,6 +41,7 @@ Public Class ClLine
             ' is divided by zero.
             If (p2.xCoord - p1.xCoord) = 0 Then
                 y = p1.xCoord
+                vertical = True
             Else
                 Dim x1 As Double = p1.xCoord
                 Dim y1 As Double = p1.yCoord
@@ -83,8 +85,8 @@ Public Class ClLine
 
     ' Methods
     Public Function intersection(ByVal line As ClLine) As ClGearPoint
-        ' Lines with equal y and equal m, including identical lines, count as parallel and return
-        ' Nothing.
+        ' Two vertical lines, or two other lines with equal m, including identical lines, count as
+        ' parallel and return Nothing.
         If Not parallelTo(line) Then
             Dim xSchnitt, ySchnitt As Double
             ' wenn beide linien parallel zur x achse oder y achse sind 
@@ -134,28 +136,28 @@ Public Class ClLine
     End Function
     Public Function equalTo(ByVal line As ClLine) As Boolean
         Dim bool As Boolean = False
-        If line.yVal = Me.y And line.mVal = Me.m And line.bVal = Me.b Then bool = True
+        If line.yVal = Me.y And line.mVal = Me.m And line.bVal = Me.b And line.parallelToY() = parallelToY() Then bool = True
         Return bool
     End Function
     Public Function parallelTo(ByVal line As ClLine) As Boolean
         Dim bool As Boolean = False
-        If line.yVal = Me.y And line.mVal = Me.m Then bool = True
+        If line.parallelToY() = parallelToY() And (parallelToY() Or line.mVal = Me.m) Then bool = True
         Return bool
     End Function
     ''' <summary>
-    ''' True for a horizontal line y = b. The all-zero line passes both this test and parallelToY.
+    ''' True for a horizontal line y = b.
     ''' </summary>
     Public Function parallelToX() As Boolean
         Dim bool As Boolean = False
-        If y = 0 And m = 0 Then bool = True
+        If Not parallelToY() And m = 0 Then bool = True
         Return bool
     End Function
     ''' <summary>
-    ''' True when m and b are zero, which is how a vertical line is stored.
+    ''' True for a vertical line: one marked so, or one with its x position in y.
     ''' </summary>
     Public Function parallelToY() As Boolean
         Dim bool As Boolean = False
-        If m = 0 And b = 0 Then bool = True
+        If vertical Or y <> 0 Then bool = True
         Return bool
     End Function
 

@@ -351,4 +351,19 @@ Public Class GearTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub VerticalLinesAreParallelAndOneAtXZeroIsNoXAxis()
+        Dim vertikal1 As New ClLine(New ClGearPoint(1, 0), New ClGearPoint(1, 5))
+        Dim vertikal2 As New ClLine(New ClGearPoint(2, 0), New ClGearPoint(2, 5))
+        Dim yAchse As New ClLine(New ClGearPoint(0, 0), New ClGearPoint(0, 5))
+        Dim xAchse As New ClLine(New ClGearPoint(0, 0), New ClGearPoint(5, 0))
+        Dim schraeg As New ClLine(New ClGearPoint(0, 2), New ClGearPoint(4, 6))
+        Assert.Null(vertikal1.intersection(vertikal2))
+        Assert.False(yAchse.equalTo(xAchse))
+        Dim p As ClGearPoint = yAchse.intersection(schraeg)
+        Assert.Equal({0.0, 2.0}, {p.xCoord, p.yCoord})
+        p = xAchse.intersection(yAchse)
+        Assert.Equal({0.0, 0.0}, {p.xCoord, p.yCoord})
+    End Sub
+
 End Class
