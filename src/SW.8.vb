@@ -78,7 +78,7 @@ Partial Module SW
         Else
             vTmpArray = swSelMgr.GetSelectedObject6(1, -1)
         End If
-        attVal = vTmpArray.GetSpecificFeature
+        If Not vTmpArray Is Nothing Then attVal = vTmpArray.GetSpecificFeature
         If error_ = True Then
             swSelMgr = SWPart.SelectionManager
             If Val(sldwversion) < 14 Then

@@ -409,7 +409,7 @@ aufraeumen:
         End If
 
 
-        theFeat = ent.GetSpecificFeature
+        If Not ent Is Nothing Then theFeat = ent.GetSpecificFeature
 
         If flag Then
 
