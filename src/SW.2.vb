@@ -90,7 +90,7 @@ Partial Module SW
             id = 1
             ' Only part documents are scanned. Any other active document type leaves the result at
             ' "---".
-            If Not activDoc Is Nothing And activDoc.GetType = swDocumentTypes_e.swDocPART Then
+            If Not activDoc Is Nothing AndAlso activDoc.GetType = swDocumentTypes_e.swDocPART Then
                 selmgr = activDoc.SelectionManager
                 If Val(sldwversion) < 14 Then
                     Try
@@ -311,6 +311,7 @@ Partial Module SW
                 activDoc = SWApp.ActivateDoc2(mystr, True, errorCode)
             End If
         End If
+nix:
         'Aufräumen
         If Not EAparameter Is Nothing Then
             If Marshal.IsComObject(EAparameter) Then Marshal.ReleaseComObject(EAparameter)
@@ -369,7 +370,6 @@ Partial Module SW
                 End If
             Next
         End If
-nix:
         Return getting1
     End Function
 End Module
