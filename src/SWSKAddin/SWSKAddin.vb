@@ -59,6 +59,7 @@ Namespace SWSKAddin
                 addinkey.SetValue("Description", "eAssistant CAD-PlugIn - SolidWorks")
                 addinkey.SetValue("Title", "eAssistant")
             End If
+            addinkey.Close()
 
 
 
@@ -67,6 +68,7 @@ Namespace SWSKAddin
                     & t.GUID.ToString() & "}"
             Dim addinkeyUser As RegistryKey = hkcu.CreateSubKey(keyname)
             addinkeyUser.SetValue(Nothing, 0)
+            addinkeyUser.Close()
 
         End Sub
 
@@ -82,13 +84,13 @@ Namespace SWSKAddin
             Try
                 keyname = "SOFTWARE\SolidWorks\Addins\{" _
                                   & t.GUID.ToString() & "}"
-                ' DeleteSubKeyTree throws if the key is absent, so a missing machine key also
-                ' skips the per-user deletion below.
-                hklm.DeleteSubKeyTree(keyname)
+                ' An absent key is passed over, so a missing machine key does not keep the
+                ' per-user key below.
+                hklm.DeleteSubKeyTree(keyname, False)
 
                 keyname = "Software\SolidWorks\AddInsStartup\{" _
                         & t.GUID.ToString() & "}"
-                hkcu.DeleteSubKeyTree(keyname)
+                hkcu.DeleteSubKeyTree(keyname, False)
 
 
             Catch e As Exception
