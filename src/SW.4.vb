@@ -261,9 +261,6 @@ Partial Module SW
                                 selectbody = True
                                 If Not surfaceStart.IsPlane Then
                                     'New gear
-                                    default_template = SWApp.GetUserPreferenceStringValue(swUserPreferenceStringValue_e.swDefaultTemplatePart)
-                                    part = SWApp.NewDocument(default_template, swDwgPaperSizes_e.swDwgPaperAsize, 0, 0)     'creates a new empty entity
-
                                     bodyFirst = Nothing
                                     surfaceStart = Nothing
 
