@@ -245,6 +245,9 @@ Partial Module SW
                                                 GoTo cleanup
                                             End If
 
+                                            ' The update is given up, so its preferences are
+                                            ' restored before the new part.
+                                            setpreftoggle()
                                             ' neues Bauteil öffnen
                                             defaultTemplate = SWApp.GetUserPreferenceStringValue(swUserPreferenceStringValue_e.swDefaultTemplatePart)
                                             swModel = SWApp.NewDocument(defaultTemplate, 0, 0.0, 0.0)
@@ -481,6 +484,10 @@ Partial Module SW
         swModel.ViewZoomtofit2()
 
 
+' Reached both after normal completion and through On Error, which shows the error.
+wrapup:
+        If Err.Number <> 0 Then MsgBox("Error: " & Err.Description & ", Errornummer: " & Err.Number, , msgboxHeadline)
+
         If Val(sldwversion) < 16 Then
             swModel.SetAddToDB(False)
         Else
@@ -488,9 +495,6 @@ Partial Module SW
         End If
 
         swModel.ClearSelection2(True)
-
-' Reached both after normal completion and through On Error.
-wrapup:
 
         setpreftoggle()
 

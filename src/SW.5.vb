@@ -131,6 +131,7 @@ FEHLER:
 
             End If
         Catch ex As Exception
+            MsgBox("Error: " & Err.Description & ", Errornummer: " & Err.Number, , msgboxHeadline)
         Finally
             setpreftoggle()
         End Try
