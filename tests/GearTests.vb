@@ -223,6 +223,8 @@ Public Class GearTests
         Assert.Contains("path=Helix1 twist=3", feature(dump, "Cut-Sweep1"))
         Assert.Contains("spline 13 points", feature(dump, "3DSketch1"))
         Assert.Contains("guides=3DSketch1", feature(dump, "Cut-Loft1"))
+        ' each gap point is turned by its angle from the axis, asin(x / radius)
+        Assert.Contains("spline 3 points (0.004031,0.0125,-0.027138) (0.007038,0.010757,-0.026584) (0.009926,0.0125,-0.025577)", feature(dump, "3DSketch2"))
         Assert.Contains("seeds=Cut-Loft1 axis=Axis1 count=17", feature(dump, "CirPattern1"))
         Assert.Contains("seeds=Cut-Sweep1 axis=Axis1 count=17", feature(dump, "CirPattern2"))
         Assert.Contains("sketch=Sketch2 path=Helix2", feature(dump, "Cut-Sweep2"))
