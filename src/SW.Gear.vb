@@ -17,7 +17,7 @@ Partial Module SW
         'Wird zu Beginn des Modellaufbaus aufgerufen
         '-------------------------------------
         Dim selectbody As Boolean
-        Dim Id As Long
+        Dim refEntityType As Long
         Dim axisBody As Object = Nothing
         Dim anzahlProfile As Integer
         Dim anz_zaehne As Integer
@@ -33,10 +33,10 @@ Partial Module SW
         Dim partDimension As Object = Nothing
         Dim e_dk As Double = 0
         Dim helixName As String
-        Dim name_plane_cuttingOne As String
+        Dim sketchName As String
         Dim planeFirstEnd_name As String = ""
-        Dim axisFirstEnd As String = ""
-        Dim axisSecondEnd As String = ""
+        Dim axisPlane1_name As String = ""
+        Dim axisPlane2_name As String = ""
         Dim namePlaneVorne As String = ""
         Dim namePlaneHinten As String = ""
         Dim status As Boolean
@@ -44,34 +44,34 @@ Partial Module SW
         Dim faceArray() As Object = Nothing
         Dim e_dimzw As Object = Nothing
         Dim axisStart As Object = Nothing
-        Dim featureBodyAuslauf As SldWorks.Feature = Nothing
+        Dim faceFeature As SldWorks.Feature = Nothing
         Dim myfmr As SldWorks.FeatureManager = Nothing
         Dim aktuelleBreite As Double
         Dim spiralpathsplines As SldWorks.Sketch
-        Dim pitchRadius As Double
-        Dim imArMe2 As Short
+        Dim helixPitch As Double
+        Dim attrIndex As Short
         Dim circlesketch As Object = Nothing
         Dim swDimension As Object = Nothing
         Dim model_doc As SldWorks.ModelDocExtension = Nothing
         Dim myPattern As Object = Nothing
-        Dim Bodyselect1Done As Boolean
+        Dim newBlank As Boolean
         Dim xmlNodeList_gear As XmlNodeList = Nothing
         Dim transformedAxisVec() As Double
         Dim transformedAxis As SldWorks.MathPoint = Nothing
         Dim transformedPlane As SldWorks.MathPoint = Nothing
-        Dim namePlaneVorneBody As Object = Nothing
-        Dim namePlaneHintenBody As Object = Nothing
+        Dim auslaufFeatureVorne As Object = Nothing
+        Dim auslaufFeatureHinten As Object = Nothing
         Dim axis As Object = Nothing
         Dim xml_Doc1_gear As XmlDocument = Nothing
         Dim count As Integer
         Dim selectedObjectType As Integer
         Dim selectedObjectType2 As Integer
         Dim bodyFirst As Object = Nothing
-        Dim move As Boolean
+        Dim ok As Boolean
         Dim surfaceStart As SldWorks.Surface = Nothing
-        Dim oberflachenString As String
+        Dim storedXml As String
         Dim part As SldWorks.ModelDoc2 = Nothing
-        Dim thisBody As Object = Nothing
+        Dim activeDoc As Object = Nothing
         Dim offsetSpline(0, 0) As Double
         Dim plane() As Double
         Dim factor_init As Integer
@@ -88,46 +88,46 @@ Partial Module SW
         Dim myFeature As Object = Nothing
         Dim spiralFeature As Object = Nothing
         Dim profilSchritt As Double
-        Dim ordinary As Short
+        Dim searchStep As Short
         Dim Selection As Object = Nothing
         Dim sketchSegmentArray() As Object = Nothing
         Dim sketchsegments(2) As SldWorks.SketchSegment
         Dim sketch As Object = Nothing
         Dim currentsketch As Object = Nothing
         Dim lastsketch As Object = Nothing
-        Dim skpatternfeature As Object = Nothing
+        Dim sketchVorne As Object = Nothing
         Dim profileVorne() As Object
-        Dim skpatternfeatureHinten As Object = Nothing
+        Dim sketchHinten As Object = Nothing
         Dim profileHinten() As Object
         Dim sketchPoint As SldWorks.SketchPoint = Nothing
-        Dim patternfeaturedefinition As Object = Nothing
+        Dim helixFeature As Object = Nothing
         Dim splinePoints() As Double
         Dim helixRichtung As Boolean
         Dim winkel_wickeln As Double
         Dim normalizedAxis(2) As Double
-        Dim mathPointxAxis As SldWorks.MathPoint = Nothing
+        Dim mathPointzAxis As SldWorks.MathPoint = Nothing
         Dim originalVec(2) As Double
         Dim mathPointorigin As SldWorks.MathPoint = Nothing
         Dim tgl_AttrParam As SldWorks.Attribute = Nothing
         Dim tgl_AttDef_CAD As SldWorks.AttributeDef = Nothing
         Dim dimension_zw As SldWorks.Dimension = Nothing
         Dim dimensionDA As SldWorks.DisplayDimension = Nothing
-        Dim proe_nebenmodell As SldWorks.Entity = Nothing
+        Dim selectedEntity As SldWorks.Entity = Nothing
         Dim selectedFeature As SldWorks.Feature = Nothing
-        Dim partGear As SldWorks.Feature = Nothing
-        Dim moVector As SldWorks.MathUtility = Nothing
+        Dim feat As SldWorks.Feature = Nothing
+        Dim mathUtil As SldWorks.MathUtility = Nothing
         Dim revolveFeatureDef As SldWorks.RevolveFeatureData2 = Nothing
         Dim selectdata As SldWorks.SelectData = Nothing
         Dim splinePointsKurz() As Double
-        Dim newXmloffset As Double
-        Dim connectPoint As Double
+        Dim tipEndX As Double
+        Dim tipEndY As Double
         Dim verzahnungssoftware As String = ""
-        Dim vecauslauf(2) As Double
+        Dim ursprung(2) As Double
         Dim startX As Double
         Dim startX1 As Double
         Dim startY As Double
         Dim startY1 As Double
-        Dim myFrameMove As frmOffset
+        Dim offsetForm As frmOffset
         Dim messageGeometry As frmMessageGE
         Dim sketchArc As SldWorks.SketchArc
         Dim tempName As String
@@ -137,7 +137,7 @@ Partial Module SW
         Dim myPlane As SldWorks.RefPlane
         Dim mySketchX As SldWorks.Sketch
         Dim myPlaneUp() As Double
-        Dim planarFaces() As Object
+        Dim featureFaces() As Object
         Dim maxProfile As Integer
 
         'wenn noch keine SW-Instanz vorhanden, abbrechen
@@ -173,7 +173,7 @@ Partial Module SW
             aktuelleBreite = 0
             auslaufAnfang = False
             auslaufEnde = False
-            Bodyselect1Done = False
+            newBlank = False
             partfaktor = 1
             x_av = 0
             y_av = 0
@@ -219,13 +219,13 @@ Partial Module SW
                                     Selection.DeSelect2(2, -1)  'muss das erste deselektieren
                                 End If
 
-                                move = part.InsertAxis2(True)
+                                ok = part.InsertAxis2(True)
                                 ' On success the new axis is the last feature before the rollback
                                 ' bar, so the walk keeps the last feature that is not rolled back.
                                 ' Anything that is not a RefAxis is dropped, and the axis is then
                                 ' taken from the planes. If InsertAxis2 fails, axisBody keeps the
                                 ' selected datum axis.
-                                If move Then
+                                If ok Then
                                     axisStart = part.FirstFeature
                                     Do While axisStart IsNot Nothing
                                         If axisStart.IsRolledBack = True Then
@@ -240,7 +240,7 @@ Partial Module SW
                                     End If
                                 End If
                                 part.ClearSelection2(True)
-                                move = part.Extension.SelectByID2(bodyFirst.name, "PLANE", 0, 0, 0, False, 0, Nothing, 0)
+                                ok = part.Extension.SelectByID2(bodyFirst.name, "PLANE", 0, 0, 0, False, 0, Nothing, 0)
                             Else
                                 ' Any other selection of two items starts a new part from the
                                 ' default part template.
@@ -278,21 +278,21 @@ Partial Module SW
                                 tgl_AttDef_CAD.Register()
 
                                 selectedFeature = Selection.GetSelectedObject6(1, -1)
-                                proe_nebenmodell = Selection.GetSelectedObject5(1)
-                                If Not proe_nebenmodell Is Nothing Then
-                                    imArMe2 = 0
+                                selectedEntity = Selection.GetSelectedObject5(1)
+                                If Not selectedEntity Is Nothing Then
+                                    attrIndex = 0
                                     tgl_AttrParam = Nothing
                                     ' Attribute instances are probed at indices 0 to 99 and the
                                     ' first hit wins. If none is found, tgl_AttrParam stays
                                     ' Nothing and a new part is created.
-                                    Do While tgl_AttrParam Is Nothing And imArMe2 < 100
-                                        tgl_AttrParam = proe_nebenmodell.FindAttribute(tgl_AttDef_CAD, imArMe2)
-                                        imArMe2 = imArMe2 + 1
+                                    Do While tgl_AttrParam Is Nothing And attrIndex < 100
+                                        tgl_AttrParam = selectedEntity.FindAttribute(tgl_AttDef_CAD, attrIndex)
+                                        attrIndex = attrIndex + 1
                                     Loop
 
                                     If Not tgl_AttrParam Is Nothing Then
                                         AttParam = tgl_AttrParam.GetParameter("GALBEDOR_eACalculation_Data")
-                                        oberflachenString = AttParam.GetStringValue
+                                        storedXml = AttParam.GetStringValue
 
                                         myBauteil = tgl_AttrParam.GetEntity()
 
@@ -300,7 +300,7 @@ Partial Module SW
                                         ' With no resolver set, external entities or DTDs
                                         ' referenced by the stored XML are not fetched.
                                         xml_Doc1_gear.XmlResolver = Nothing
-                                        xml_Doc1_gear.LoadXml(oberflachenString)
+                                        xml_Doc1_gear.LoadXml(storedXml)
 
                                         xmlNodeList_gear = xml_Doc1_gear.GetElementsByTagName("Calculation")
 
@@ -329,14 +329,14 @@ Partial Module SW
                                             ' counts as helical. A Zahnwelle is always treated as
                                             ' straight.
                                             If (beta = 0 And gear.beta = 0) Or (beta <> 0 And gear.beta <> 0) Then
-                                                partGear = part.FirstFeature
-                                                Do While partGear IsNot Nothing
+                                                feat = part.FirstFeature
+                                                Do While feat IsNot Nothing
 
                                                     ' Scans every feature for the dimensions named when
                                                     ' the blank was built: eA_dk on the tip circle and
                                                     ' eA_di on the bore or ring circle. A later match
                                                     ' overwrites an earlier one.
-                                                    dimensionDA = partGear.GetFirstDisplayDimension
+                                                    dimensionDA = feat.GetFirstDisplayDimension
                                                     Do While Not dimensionDA Is Nothing
                                                         dimension_zw = dimensionDA.GetDimension
                                                         If dimension_zw.Name = "eA_dk" Then
@@ -345,9 +345,9 @@ Partial Module SW
                                                             e_di = dimension_zw.Value
                                                         End If
 
-                                                        dimensionDA = partGear.GetNextDisplayDimension(dimensionDA)
+                                                        dimensionDA = feat.GetNextDisplayDimension(dimensionDA)
                                                     Loop
-                                                    partGear = partGear.GetNextFeature
+                                                    feat = feat.GetNextFeature
 
                                                 Loop
                                                 ' e_dk = 0 means no dimension named eA_dk was found,
@@ -422,10 +422,10 @@ Partial Module SW
                         ' bfrmOffset suppresses the dialog.
                         If Not bodyFirst Is Nothing Then
                             If bfrmOffset = False Then
-                                myFrameMove = New frmOffset
-                                myFrameMove.TopMost = True  'Formular erscheint immer im Vordergrund
-                                myFrameMove.StartPosition = FormStartPosition.CenterParent
-                                myFrameMove.ShowDialog()
+                                offsetForm = New frmOffset
+                                offsetForm.TopMost = True  'Formular erscheint immer im Vordergrund
+                                offsetForm.StartPosition = FormStartPosition.CenterParent
+                                offsetForm.ShowDialog()
                             End If
                             If abbruch = True Then
                                 Exit Sub
@@ -559,14 +559,14 @@ Partial Module SW
 
             'Ebenen ermitteln
             axisStart = part.FirstFeature
-            ordinary = 1
+            searchStep = 1
             status = False
             ' Walks forward from the first feature, which is itself never checked, to the next
             ' three RefPlane features. Each loop starts where the previous one stopped and takes
-            ' at most 29 steps. planeFirstEnd_name receives the first plane, and axisFirstEnd and
-            ' axisSecondEnd receive the next two. A plane that is not found leaves its name empty
+            ' at most 29 steps. planeFirstEnd_name receives the first plane, and axisPlane1_name and
+            ' axisPlane2_name receive the next two. A plane that is not found leaves its name empty
             ' and its refplane slot Nothing.
-            Do While Not (status = True Or ordinary >= 30)  'Schleifendurchlauf nur während Ebenen existieren und nur maximal 30 Durchläufe
+            Do While Not (status = True Or searchStep >= 30)  'Schleifendurchlauf nur während Ebenen existieren und nur maximal 30 Durchläufe
                 If axisStart IsNot Nothing Then
                     axisStart = axisStart.GetNextFeature
                     If Not axisStart Is Nothing Then
@@ -577,37 +577,37 @@ Partial Module SW
                         End If
                     End If
                 End If
-                ordinary = ordinary + 1
+                searchStep = searchStep + 1
             Loop
-            ordinary = 1
+            searchStep = 1
             status = False
-            Do While Not (status = True Or ordinary >= 30)  'Schleifendurchlauf nur während Ebenen existieren und nur maximal 30 Durchläufe
+            Do While Not (status = True Or searchStep >= 30)  'Schleifendurchlauf nur während Ebenen existieren und nur maximal 30 Durchläufe
                 If axisStart IsNot Nothing Then
                     axisStart = axisStart.GetNextFeature
                     If Not axisStart Is Nothing Then
                         If axisStart.GetTypeName = "RefPlane" Then
                             status = True
-                            axisFirstEnd = axisStart.name
+                            axisPlane1_name = axisStart.name
                             refplane(1) = axisStart.GetSpecificFeature2
                         End If
                     End If
                 End If
-                ordinary = ordinary + 1
+                searchStep = searchStep + 1
             Loop
-            ordinary = 1
+            searchStep = 1
             status = False
-            Do While Not (status = True Or ordinary >= 30)  'Schleifendurchlauf nur während Ebenen existieren und nur maximal 30 Durchläufe
+            Do While Not (status = True Or searchStep >= 30)  'Schleifendurchlauf nur während Ebenen existieren und nur maximal 30 Durchläufe
                 If axisStart IsNot Nothing Then
                     axisStart = axisStart.GetNextFeature
                     If Not axisStart Is Nothing Then
                         If axisStart.GetTypeName = "RefPlane" Then
                             status = True
-                            axisSecondEnd = axisStart.name
+                            axisPlane2_name = axisStart.name
                             refplane(2) = axisStart.GetSpecificFeature2
                         End If
                     End If
                 End If
-                ordinary = ordinary + 1
+                searchStep = searchStep + 1
             Loop
 
             Selection = part.SelectionManager
@@ -618,8 +618,8 @@ Partial Module SW
             part.SketchManager.AddToDB = True
             If bodyFirst Is Nothing Then
                 'ab hier wird Part neu aufgebaut
-                Bodyselect1Done = True
-                move = model_doc.SelectByID2(planeFirstEnd_name, "PLANE", 0, 0, 0, False, 0, objCallout, 0)
+                newBlank = True
+                ok = model_doc.SelectByID2(planeFirstEnd_name, "PLANE", 0, 0, 0, False, 0, objCallout, 0)
 
                 part.SketchManager.InsertSketch(True)   'open Sketchmode
                 ' This is the tip diameter in millimetres, with the user allowance added in
@@ -654,7 +654,7 @@ Partial Module SW
                 If gear.z > 0 Then
                     ' Extrudes in one direction by the face width in metres. Its first dimension
                     ' is renamed eA_lw.
-                    part.FeatureManager.FeatureExtrusion2(True, False, True, 0, 0, (gear.b / 1000), 0, False, False, False, False, 0, 0, False, False, False, False, True, False, True, 0, 0, False)
+                    part.FeatureManager.FeatureExtrusion2(True, False, True, swEndConditions_e.swEndCondBlind, swEndConditions_e.swEndCondBlind, (gear.b / 1000), 0, False, False, False, False, 0, 0, False, False, False, False, True, False, True, 0, 0, False)
 
                     Selection = part.SelectionManager
                     myBody = Selection.GetSelectedObject6(1, -1)
@@ -668,7 +668,7 @@ Partial Module SW
                     End If
 
                 Else
-                    part.FeatureManager.FeatureExtrusion2(True, False, True, 0, 0, (gear.b / 1000), 0, False, False, False, False, 0, 0, False, False, False, False, True, False, True, 0, 0, False)
+                    part.FeatureManager.FeatureExtrusion2(True, False, True, swEndConditions_e.swEndCondBlind, swEndConditions_e.swEndCondBlind, (gear.b / 1000), 0, False, False, False, False, 0, 0, False, False, False, False, True, False, True, 0, 0, False)
                     Selection = part.SelectionManager
                     myBody = Selection.GetSelectedObject6(1, -1)
                     part.ClearSelection2(True)
@@ -686,20 +686,20 @@ Partial Module SW
 
             ' For an existing plane or face, this works out which model axis is the gear axis and
             ' where the gear centre lies in the sketch plane.
-            If Not Bodyselect1Done Then
+            If Not newBlank Then
                 'in diesem Fall wurde bereits Part gestaltet
-                moVector = SWApp.GetMathUtility
+                mathUtil = SWApp.GetMathUtility
                 ' Transforming (0,0,1) by a plane's transform gives that plane's normal in model
                 ' coordinates.
                 normalizedAxis(0) = 0
                 normalizedAxis(1) = 0
                 normalizedAxis(2) = 1
-                mathPointxAxis = moVector.CreatePoint(normalizedAxis)
+                mathPointzAxis = mathUtil.CreatePoint(normalizedAxis)
 
                 originalVec(0) = 0
                 originalVec(1) = 0
                 originalVec(2) = 0
-                mathPointorigin = moVector.CreatePoint(originalVec)
+                mathPointorigin = mathUtil.CreatePoint(originalVec)
 
                 If selectbody = True Then
                     transformedAxisVec = bodyFirst.normal
@@ -707,9 +707,9 @@ Partial Module SW
                     plane = surfaceStart.PlaneParams
                     ' Indices 3 to 5 of PlaneParams hold a point on the plane, which is the first
                     ' guess for the gear centre.
-                    vecauslauf(0) = plane(3)
-                    vecauslauf(1) = plane(4)
-                    vecauslauf(2) = plane(5)
+                    ursprung(0) = plane(3)
+                    ursprung(1) = plane(4)
+                    ursprung(2) = plane(5)
                     axisStart = bodyFirst.GetFeature
 
                     featureType = axisStart.GetTypeName2
@@ -729,14 +729,14 @@ Partial Module SW
                             refAxisParams = axis.GetSpecificFeature2.GetRefAxisParams
 
                             If Not (transformedAxisVec(0) < 0.0001 And transformedAxisVec(0) > -0.001) Then
-                                vecauslauf(1) = refAxisParams(4)
-                                vecauslauf(2) = refAxisParams(5)
+                                ursprung(1) = refAxisParams(4)
+                                ursprung(2) = refAxisParams(5)
                             ElseIf Not (transformedAxisVec(1) < 0.0001 And transformedAxisVec(1) > -0.001) Then
-                                vecauslauf(0) = refAxisParams(3)
-                                vecauslauf(2) = refAxisParams(5)
+                                ursprung(0) = refAxisParams(3)
+                                ursprung(2) = refAxisParams(5)
                             ElseIf Not (transformedAxisVec(2) < 0.0001 And transformedAxisVec(2) > -0.001) Then
-                                vecauslauf(0) = refAxisParams(3)
-                                vecauslauf(1) = refAxisParams(4)
+                                ursprung(0) = refAxisParams(3)
+                                ursprung(1) = refAxisParams(4)
                             End If
 
                         ElseIf selectedObjectType = swSelectType_e.swSelSKETCHSEGS Then
@@ -752,8 +752,8 @@ Partial Module SW
                             ' hoch shifts the index into myPlaneUp so the same normal components
                             ' are read from either array. The offset is 6 when the reference
                             ' entity type is 4, and 0 otherwise.
-                            myEntity = mySketchX.GetReferenceEntity(Id)
-                            If Id = 4 Then
+                            myEntity = mySketchX.GetReferenceEntity(refEntityType)
+                            If refEntityType = swSelectType_e.swSelDATUMPLANES Then
                                 myPlane = myEntity
                                 myPlaneUp = myPlane.GetRefPlaneParams
                                 hoch = 6
@@ -763,21 +763,21 @@ Partial Module SW
                             End If
                             If Not (transformedAxisVec(0) < 0.0001 And transformedAxisVec(0) > -0.001) Then
                                 If Not (myPlaneUp(1 + hoch) < 0.0001 And myPlaneUp(1 + hoch) > -0.001) Then
-                                    vecauslauf(2) = sketchPoint.Y * -1
+                                    ursprung(2) = sketchPoint.Y * -1
                                 Else
-                                    vecauslauf(1) = sketchPoint.Y
+                                    ursprung(1) = sketchPoint.Y
                                 End If
                             ElseIf Not (transformedAxisVec(1) < 0.0001 And transformedAxisVec(1) > -0.001) Then
                                 If Not (myPlaneUp(0 + hoch) < 0.0001 And myPlaneUp(0 + hoch) > -0.001) Then
-                                    vecauslauf(2) = sketchPoint.X * -1
+                                    ursprung(2) = sketchPoint.X * -1
                                 Else
-                                    vecauslauf(0) = sketchPoint.X
+                                    ursprung(0) = sketchPoint.X
                                 End If
                             ElseIf Not (transformedAxisVec(2) < 0.0001 And transformedAxisVec(2) > -0.001) Then
                                 If Not (myPlaneUp(0 + hoch) < 0.0001 And myPlaneUp(0 + hoch) > -0.001) Then
-                                    vecauslauf(1) = sketchPoint.Y
+                                    ursprung(1) = sketchPoint.Y
                                 Else
-                                    vecauslauf(0) = sketchPoint.X
+                                    ursprung(0) = sketchPoint.X
                                 End If
                             End If
 
@@ -786,14 +786,14 @@ Partial Module SW
                             axis = axis.GetStartVertex
                             refAxisParams = axis.GetPoint
                             If Not (transformedAxisVec(0) < 0.0001 And transformedAxisVec(0) > -0.001) Then
-                                vecauslauf(1) = refAxisParams(1)
-                                vecauslauf(2) = refAxisParams(2)
+                                ursprung(1) = refAxisParams(1)
+                                ursprung(2) = refAxisParams(2)
                             ElseIf Not (transformedAxisVec(1) < 0.0001 And transformedAxisVec(1) > -0.001) Then
-                                vecauslauf(0) = refAxisParams(0)
-                                vecauslauf(2) = refAxisParams(2)
+                                ursprung(0) = refAxisParams(0)
+                                ursprung(2) = refAxisParams(2)
                             ElseIf Not (transformedAxisVec(2) < 0.0001 And transformedAxisVec(2) > -0.001) Then
-                                vecauslauf(0) = refAxisParams(0)
-                                vecauslauf(1) = refAxisParams(1)
+                                ursprung(0) = refAxisParams(0)
+                                ursprung(1) = refAxisParams(1)
                             End If
 
                         End If
@@ -803,23 +803,23 @@ Partial Module SW
                     End If
                 Else
                     'plane Surface
-                    transformedAxis = mathPointxAxis.MultiplyTransform(bodyFirst.GetSpecificFeature2.Transform)
+                    transformedAxis = mathPointzAxis.MultiplyTransform(bodyFirst.GetSpecificFeature2.Transform)
                     transformedAxisVec = transformedAxis.ArrayData
                     plane = bodyFirst.GetSpecificFeature2.GetRefPlaneParams
                     refAxisParams = axisBody.GetSpecificFeature2.GetRefAxisParams
                     If Not (transformedAxisVec(0) < 0.0001 And transformedAxisVec(0) > -0.001) Then
-                        vecauslauf(0) = plane(2) * plane(5)
-                        vecauslauf(1) = refAxisParams(4)
-                        vecauslauf(2) = refAxisParams(5)
+                        ursprung(0) = plane(2) * plane(5)
+                        ursprung(1) = refAxisParams(4)
+                        ursprung(2) = refAxisParams(5)
                         factor_init = CInt(plane(5))
                     ElseIf Not (transformedAxisVec(1) < 0.0001 And transformedAxisVec(1) > -0.001) Then
-                        vecauslauf(0) = refAxisParams(3)
-                        vecauslauf(1) = plane(2) * plane(3)
-                        vecauslauf(2) = refAxisParams(5)
+                        ursprung(0) = refAxisParams(3)
+                        ursprung(1) = plane(2) * plane(3)
+                        ursprung(2) = refAxisParams(5)
                     ElseIf Not (transformedAxisVec(2) < 0.0001 And transformedAxisVec(2) > -0.001) Then
-                        vecauslauf(0) = refAxisParams(3)
-                        vecauslauf(1) = refAxisParams(4)
-                        vecauslauf(2) = plane(2) * plane(3) * (-1)
+                        ursprung(0) = refAxisParams(3)
+                        ursprung(1) = refAxisParams(4)
+                        ursprung(2) = plane(2) * plane(3) * (-1)
                         factor_init = CInt(-1 * plane(8))
                     End If
                 End If
@@ -838,8 +838,8 @@ Partial Module SW
                     matrix_index(0) = 0
                     matrix_index(1) = 1
                     matrix_index(2) = 2
-                    x_av = vecauslauf(2) * partfaktor
-                    y_av = vecauslauf(1)
+                    x_av = ursprung(2) * partfaktor
+                    y_av = ursprung(1)
                 ElseIf Not (transformedAxisVec(1) < 0.0001 And transformedAxisVec(1) > -0.001) Then
                     If transformedAxisVec(1) < 0 Then
                         partfaktor = 1
@@ -851,15 +851,15 @@ Partial Module SW
                     matrix_index(1) = 2
                     matrix_index(2) = 0
                     If gear.beta = 0 Then
-                        x_av = vecauslauf(0) * partfaktor
-                        y_av = vecauslauf(2)
+                        x_av = ursprung(0) * partfaktor
+                        y_av = ursprung(2)
                     Else
                         If selectbody = True Then
-                            x_av = vecauslauf(0)
-                            y_av = vecauslauf(2) * partfaktor
+                            x_av = ursprung(0)
+                            y_av = ursprung(2) * partfaktor
                         Else
-                            x_av = vecauslauf(0) * (-1)
-                            y_av = vecauslauf(2) * partfaktor * (-1)
+                            x_av = ursprung(0) * (-1)
+                            y_av = ursprung(2) * partfaktor * (-1)
                         End If
 
                         ' Helical teeth along Y start the helix at Pi instead of Pi/2. For a datum
@@ -876,30 +876,30 @@ Partial Module SW
                     matrix_index(0) = 2
                     matrix_index(1) = 0
                     matrix_index(2) = 1
-                    x_av = vecauslauf(0) * partfaktor * (-1)
-                    y_av = vecauslauf(1)
+                    x_av = ursprung(0) * partfaktor * (-1)
+                    y_av = ursprung(1)
                 End If
 
                 'Ebenennamen tauschen, wenn eine Ebene senkrecht zur Achse liegt
                 For i_num As Integer = 1 To 2
                     ' Of the second and third plane found, one whose normal is exactly parallel to
-                    ' the axis is swapped into planeFirstEnd_name. Afterwards axisFirstEnd and
-                    ' axisSecondEnd hold the two names later passed to getaxis. The exact
+                    ' the axis is swapped into planeFirstEnd_name. Afterwards axisPlane1_name and
+                    ' axisPlane2_name hold the two names later passed to getaxis. The exact
                     ' comparison with 1 only matches planes that are precisely axis-aligned.
-                    transformedPlane = mathPointxAxis.MultiplyTransform(refplane(i_num).Transform)
+                    transformedPlane = mathPointzAxis.MultiplyTransform(refplane(i_num).Transform)
                     planeVec = transformedPlane.ArrayData
                     If Abs(transformedAxisVec(0)) = 1 Then
                         If Abs(planeVec(0)) = 1 Then
                             Select Case i_num
                                 Case 1
                                     tempName = planeFirstEnd_name
-                                    planeFirstEnd_name = axisFirstEnd
-                                    axisFirstEnd = tempName
+                                    planeFirstEnd_name = axisPlane1_name
+                                    axisPlane1_name = tempName
                                     Exit For
                                 Case 2
                                     tempName = planeFirstEnd_name
-                                    planeFirstEnd_name = axisSecondEnd
-                                    axisSecondEnd = tempName
+                                    planeFirstEnd_name = axisPlane2_name
+                                    axisPlane2_name = tempName
                                     Exit For
                             End Select
                         End If
@@ -908,13 +908,13 @@ Partial Module SW
                             Select Case i_num
                                 Case 1
                                     tempName = planeFirstEnd_name
-                                    planeFirstEnd_name = axisFirstEnd
-                                    axisFirstEnd = tempName
+                                    planeFirstEnd_name = axisPlane1_name
+                                    axisPlane1_name = tempName
                                     Exit For
                                 Case 2
                                     tempName = planeFirstEnd_name
-                                    planeFirstEnd_name = axisSecondEnd
-                                    axisSecondEnd = tempName
+                                    planeFirstEnd_name = axisPlane2_name
+                                    axisPlane2_name = tempName
                                     Exit For
                             End Select
                         End If
@@ -923,13 +923,13 @@ Partial Module SW
                             Select Case i_num
                                 Case 1
                                     tempName = planeFirstEnd_name
-                                    planeFirstEnd_name = axisFirstEnd
-                                    axisFirstEnd = tempName
+                                    planeFirstEnd_name = axisPlane1_name
+                                    axisPlane1_name = tempName
                                     Exit For
                                 Case 2
                                     tempName = planeFirstEnd_name
-                                    planeFirstEnd_name = axisSecondEnd
-                                    axisSecondEnd = tempName
+                                    planeFirstEnd_name = axisPlane2_name
+                                    axisPlane2_name = tempName
                                     Exit For
                             End Select
                         End If
@@ -941,23 +941,23 @@ Partial Module SW
             settgltempaxis(part)
 
             'bei angewählter Fläche Achse als Bodyachse erzeugen
-            If Not Bodyselect1Done And selectbody Then
+            If Not newBlank And selectbody Then
                 Try
                     ' The first cylindrical face of the feature that owns the selected face gives
                     ' the gear axis. On any error axisBody becomes Nothing, and the axis is then
                     ' taken from the planes.
-                    featureBodyAuslauf = bodyFirst.GetFeature
-                    planarFaces = featureBodyAuslauf.GetFaces
-                    For Each objectPlanar As SldWorks.Face2 In planarFaces
-                        surfaceStart = objectPlanar.GetSurface
+                    faceFeature = bodyFirst.GetFeature
+                    featureFaces = faceFeature.GetFaces
+                    For Each featureFace As SldWorks.Face2 In featureFaces
+                        surfaceStart = featureFace.GetSurface
                         If surfaceStart.IsCylinder() = True Then
 
                             Selection = part.SelectionManager
                             selectdata = Selection.CreateSelectData
 
-                            objectPlanar.select4(True, selectdata)
-                            move = part.InsertAxis2(True)
-                            If move = True Then
+                            featureFace.select4(True, selectdata)
+                            ok = part.InsertAxis2(True)
+                            If ok = True Then
                                 axisStart = part.FirstFeature
                                 Do While axisStart IsNot Nothing
                                     If axisStart.IsRolledBack = True Then
@@ -984,21 +984,21 @@ Partial Module SW
             End If
 
             'temporäre Achse verwenden, wenn keine Achse vorhanden ist
-            If axisBody Is Nothing And Not Bodyselect1Done Then
+            If axisBody Is Nothing And Not newBlank Then
                 ' Without a usable axis on an existing plane or face, the axis is built from the
                 ' two plane names.
-                axisStart = getaxis(part, axisFirstEnd, axisSecondEnd)
+                axisStart = getaxis(part, axisPlane1_name, axisPlane2_name)
             Else
                 axisStart = axisBody
             End If
 
             ' A new part with straight teeth always takes its axis from the planes. A new helical
             ' part gets it just before its pattern.
-            If Bodyselect1Done And gear.beta = 0 Then
-                axisStart = getaxis(part, axisFirstEnd, axisSecondEnd)
+            If newBlank And gear.beta = 0 Then
+                axisStart = getaxis(part, axisPlane1_name, axisPlane2_name)
             End If
 
-            If Bodyselect1Done Then
+            If newBlank Then
                 part.ClearSelection2(True)
                 model_doc.SelectByID2(planeFirstEnd_name, "PLANE", 0, 0, 0, False, 0, objCallout, 0)
             ElseIf Not selectbody Then
@@ -1029,14 +1029,14 @@ Partial Module SW
             ' End point of the tooth tip in metres. A chamfer takes precedence, then a tip
             ' rounding, and otherwise the last flank point is used.
             If gear.KK = True Then
-                newXmloffset = gear.KK1array(1).x / 1000
-                connectPoint = gear.KK1array(1).y / 1000
+                tipEndX = gear.KK1array(1).x / 1000
+                tipEndY = gear.KK1array(1).y / 1000
             ElseIf gear.hasKopfkantenrundung Then
-                newXmloffset = gear.KR1array(2).x / 1000
-                connectPoint = gear.KR1array(2).y / 1000
+                tipEndX = gear.KR1array(2).x / 1000
+                tipEndY = gear.KR1array(2).y / 1000
             Else
-                newXmloffset = gear.FL2array(gear.FL2length - 1).x / 1000
-                connectPoint = gear.FL2array(gear.FL2length - 1).y / 1000
+                tipEndX = gear.FL2array(gear.FL2length - 1).x / 1000
+                tipEndY = gear.FL2array(gear.FL2length - 1).y / 1000
             End If
             part.SketchManager.InsertSketch(True)   'close Sketchmode
 
@@ -1048,9 +1048,9 @@ Partial Module SW
                     ' auslauf1 back. Otherwise it goes one way only. Example: b = 20 and auslauf2
                     ' = 0.003 give 0.023.
                     If auslauf1 > 0 Then
-                        part.FeatureManager.FeatureCut(False, False, False, 0, 0, gear.b / 1000 + auslauf2, auslauf1, False, False, False, False, 0, 0, False, False, False, False, False, False, True)
+                        part.FeatureManager.FeatureCut(False, False, False, swEndConditions_e.swEndCondBlind, swEndConditions_e.swEndCondBlind, gear.b / 1000 + auslauf2, auslauf1, False, False, False, False, 0, 0, False, False, False, False, False, False, True)
                     Else
-                        part.FeatureManager.FeatureCut(True, False, False, 0, 0, gear.b / 1000 + auslauf2, 0, False, False, False, False, 0, 0, False, False, False, False, False, False, True)
+                        part.FeatureManager.FeatureCut(True, False, False, swEndConditions_e.swEndCondBlind, swEndConditions_e.swEndCondBlind, gear.b / 1000 + auslauf2, 0, False, False, False, False, 0, 0, False, False, False, False, False, False, True)
                     End If
 
                     Selection = part.SelectionManager
@@ -1069,7 +1069,7 @@ Partial Module SW
                             model_doc.SelectByID2(namePlaneVorne, "PLANE", 0, 0, 0, False, 0, objCallout, 0)
 
                             part.SketchManager.InsertSketch(True)
-                            skpatternfeature = part.GetActiveSketch2
+                            sketchVorne = part.GetActiveSketch2
                             profilerzeugen(part, matrix_index, partfaktor, False, x_av, y_av)
 
                             ' Draws a construction line of length 2 * fraeserRadius, one radius
@@ -1096,10 +1096,10 @@ Partial Module SW
                             ' plane and False at the end plane.
                             part.FeatureManager.FeatureRevolveCut(0.5 * Pi(), True, 0, 0, 0, False, True)
                             Selection = part.SelectionManager
-                            namePlaneVorneBody = Selection.GetSelectedObject6(1, -1)
+                            auslaufFeatureVorne = Selection.GetSelectedObject6(1, -1)
 
-                            name_plane_cuttingOne = skpatternfeature.name
-                            move = part.Extension.SelectByID2(name_plane_cuttingOne, "SKETCH", 0, 0, 0, False, 1, objCallout, 0)
+                            sketchName = sketchVorne.name
+                            ok = part.Extension.SelectByID2(sketchName, "SKETCH", 0, 0, 0, False, 1, objCallout, 0)
                             ' Hides the run-out sketch after the cut.
                             part.BlankSketch()
                         End If
@@ -1109,7 +1109,7 @@ Partial Module SW
                             model_doc.SelectByID2(namePlaneHinten, "PLANE", 0, 0, 0, False, 0, objCallout, 0)
 
                             part.SketchManager.InsertSketch(True)
-                            skpatternfeatureHinten = part.GetActiveSketch2
+                            sketchHinten = part.GetActiveSketch2
                             profilerzeugen(part, matrix_index, partfaktor, False, x_av, y_av)
 
                             startX = gear.FUarray(gear.FUlength / 2).x / 1000 - fraeserRadius + x_av
@@ -1131,10 +1131,10 @@ Partial Module SW
                             part.SketchManager.InsertSketch(True)
                             part.FeatureManager.FeatureRevolveCut(0.5 * Pi(), False, 0, 0, 0, False, True)
                             Selection = part.SelectionManager
-                            namePlaneHintenBody = Selection.GetSelectedObject6(1, -1)
+                            auslaufFeatureHinten = Selection.GetSelectedObject6(1, -1)
 
-                            name_plane_cuttingOne = skpatternfeatureHinten.name
-                            move = part.Extension.SelectByID2(name_plane_cuttingOne, "SKETCH", 0, 0, 0, False, 1, objCallout, 0)
+                            sketchName = sketchHinten.name
+                            ok = part.Extension.SelectByID2(sketchName, "SKETCH", 0, 0, 0, False, 1, objCallout, 0)
                             part.BlankSketch()
                         End If
                     End If
@@ -1142,8 +1142,8 @@ Partial Module SW
                     ' Each run-out cut is patterned on its own, with the body feature on mark 4
                     ' and the axis on mark 1.
                     If auslaufAnfang And fraeserRadius > 0 Then
-                        move = part.Extension.SelectByID2(namePlaneVorneBody.name, "BODYFEATURE", 0, 0, 0, False, 4, Nothing, 0)
-                        move = part.Extension.SelectByID2(axisStart.name, "AXIS", 0, 0, 0, True, 1, Nothing, 0)
+                        ok = part.Extension.SelectByID2(auslaufFeatureVorne.name, "BODYFEATURE", 0, 0, 0, False, 4, Nothing, 0)
+                        ok = part.Extension.SelectByID2(axisStart.name, "AXIS", 0, 0, 0, True, 1, Nothing, 0)
                         part.ActivateSelectedFeature()
                         myPattern = Nothing
                         myfmr = part.FeatureManager
@@ -1158,8 +1158,8 @@ Partial Module SW
                     End If
 
                     If auslaufEnde And fraeserRadius > 0 Then
-                        move = part.Extension.SelectByID2(namePlaneHintenBody.name, "BODYFEATURE", 0, 0, 0, False, 4, Nothing, 0)
-                        move = part.Extension.SelectByID2(axisStart.name, "AXIS", 0, 0, 0, True, 1, Nothing, 0)
+                        ok = part.Extension.SelectByID2(auslaufFeatureHinten.name, "BODYFEATURE", 0, 0, 0, False, 4, Nothing, 0)
+                        ok = part.Extension.SelectByID2(axisStart.name, "AXIS", 0, 0, 0, True, 1, Nothing, 0)
                         part.ActivateSelectedFeature()
                         myPattern = Nothing
                         myfmr = part.FeatureManager
@@ -1169,8 +1169,8 @@ Partial Module SW
 
                         setbacktgltempaxis(part)  'temp Achse löschen
                     End If
-                    move = part.Extension.SelectByID2(myFeature.name, "BODYFEATURE", 0, 0, 0, False, 4, Nothing, 0)
-                    move = part.Extension.SelectByID2(axisStart.name, "AXIS", 0, 0, 0, True, 1, Nothing, 0)
+                    ok = part.Extension.SelectByID2(myFeature.name, "BODYFEATURE", 0, 0, 0, False, 4, Nothing, 0)
+                    ok = part.Extension.SelectByID2(axisStart.name, "AXIS", 0, 0, 0, True, 1, Nothing, 0)
                     part.ActivateSelectedFeature()
                     myPattern = Nothing
                     myfmr = part.FeatureManager
@@ -1201,8 +1201,8 @@ Partial Module SW
                         Loop
                     End If
                 Else
-                    If Bodyselect1Done Then
-                        move = model_doc.SelectByID2(planeFirstEnd_name, "PLANE", 0, 0, 0, False, 0, objCallout, 0)
+                    If newBlank Then
+                        ok = model_doc.SelectByID2(planeFirstEnd_name, "PLANE", 0, 0, 0, False, 0, objCallout, 0)
 
                         part.SketchManager.InsertSketch(True)
                         circlesketch = part.SketchManager.CreateCircleByRadius(0, 0, 0, gear.d / 2000)
@@ -1220,25 +1220,25 @@ Partial Module SW
 
                         ' The helix pitch is the axial pitch times the tooth count, in metres.
                         ' Example: p_x = 10 and z = 20 give 0.2.
-                        pitchRadius = gear.p_x / 1000 * Abs(gear.z)
+                        helixPitch = gear.p_x / 1000 * Abs(gear.z)
 
                         If Not gear.schraegungsrichtung Then
                             helixRichtung = True
                         Else
                             helixRichtung = False
                         End If
-                        thisBody = SWApp.ActiveDoc
+                        activeDoc = SWApp.ActiveDoc
                         ' Helix height is 1.5 percent over the face width: b = 20 gives 0.0203, so
                         ' the path runs 0.3 mm past the blank. On a new part winkel_wickeln is
                         ' still Pi/2, which matches the literal here.
-                        thisBody.InsertHelix(True, helixRichtung, 0, 0, 2, gear.b / 1000 * 1.015, pitchRadius, 0, 0, Pi() / 2)
+                        activeDoc.InsertHelix(True, helixRichtung, 0, 0, 2, gear.b / 1000 * 1.015, helixPitch, 0, 0, Pi() / 2)
 
                         ' After InsertHelix the helix is the selected object, and its D3 and D4
                         ' dimensions are renamed.
-                        patternfeaturedefinition = Selection.GetSelectedObject6(1, -1)
+                        helixFeature = Selection.GetSelectedObject6(1, -1)
 
-                        If Not patternfeaturedefinition Is Nothing Then
-                            partDimension = patternfeaturedefinition.GetFirstDisplayDimension
+                        If Not helixFeature Is Nothing Then
+                            partDimension = helixFeature.GetFirstDisplayDimension
                             Do While Not partDimension Is Nothing
                                 partDimensionDimension = partDimension.GetDimension
 
@@ -1249,27 +1249,27 @@ Partial Module SW
                                     partDimensionDimension.name = "eA_Pitch"
                                 End If
 
-                                partDimension = patternfeaturedefinition.GetNextDisplayDimension(partDimension)
+                                partDimension = helixFeature.GetNextDisplayDimension(partDimension)
                             Loop
                         End If
 
-                        helixName = patternfeaturedefinition.name
-                        name_plane_cuttingOne = currentsketch.name
+                        helixName = helixFeature.name
+                        sketchName = currentsketch.name
                         ' For the swept cut, the profile sketch takes mark 1 and the helix takes
                         ' mark 2.
-                        move = part.Extension.SelectByID2(name_plane_cuttingOne, "SKETCH", 0, 0, 0, False, 1, objCallout, 0)  'Sketch selektiert
-                        move = part.Extension.SelectByID2(helixName, "REFERENCECURVES", 0, 0, 0, True, 2, objCallout, 0)
+                        ok = part.Extension.SelectByID2(sketchName, "SKETCH", 0, 0, 0, False, 1, objCallout, 0)  'Sketch selektiert
+                        ok = part.Extension.SelectByID2(helixName, "REFERENCECURVES", 0, 0, 0, True, 2, objCallout, 0)
                         Selection = part.SelectionManager
 
                         part.FeatureManager.InsertCutSwept3(False, True, 0, False, False, 0, 0, False, 0, 0, 0, 0, False, True, 0, True)
 
                         myFeature = Selection.GetSelectedObject6(1, -1)
-                        name_plane_cuttingOne = lastsketch.name
-                        move = part.Extension.SelectByID2(name_plane_cuttingOne, "SKETCH", 0, 0, 0, False, 1, objCallout, 0)  'Sketch selektiert
+                        sketchName = lastsketch.name
+                        ok = part.Extension.SelectByID2(sketchName, "SKETCH", 0, 0, 0, False, 1, objCallout, 0)  'Sketch selektiert
                         ' Hides the pitch circle sketch that carries the helix.
                         part.BlankSketch()
                     ElseIf Not auslaufAnfang And Not auslaufEnde Then
-                        pitchRadius = gear.p_x / 1000 * Abs(gear.z)
+                        helixPitch = gear.p_x / 1000 * Abs(gear.z)
                         If Not gear.schraegungsrichtung Then
                             helixRichtung = True
                         Else
@@ -1297,13 +1297,13 @@ Partial Module SW
                         circlesketch.GetCenterPoint2.Select4(True, selectdata)
                         part.SketchAddConstraints("sgFIXED")
                         lastsketch = part.GetActiveSketch2
-                        thisBody = SWApp.ActiveDoc
-                        thisBody.InsertHelix(True, helixRichtung, 0, 0, 2, gear.b / 1000 * 1.015, pitchRadius, 0, 0, winkel_wickeln)
+                        activeDoc = SWApp.ActiveDoc
+                        activeDoc.InsertHelix(True, helixRichtung, 0, 0, 2, gear.b / 1000 * 1.015, helixPitch, 0, 0, winkel_wickeln)
 
-                        patternfeaturedefinition = Selection.GetSelectedObject6(1, -1)
+                        helixFeature = Selection.GetSelectedObject6(1, -1)
 
-                        If Not patternfeaturedefinition Is Nothing Then
-                            partDimension = patternfeaturedefinition.GetFirstDisplayDimension
+                        If Not helixFeature Is Nothing Then
+                            partDimension = helixFeature.GetFirstDisplayDimension
                             Do While Not partDimension Is Nothing
                                 partDimensionDimension = partDimension.GetDimension
 
@@ -1314,25 +1314,25 @@ Partial Module SW
                                     partDimensionDimension.name = "eA_Pitch"
                                 End If
 
-                                partDimension = patternfeaturedefinition.GetNextDisplayDimension(partDimension)
+                                partDimension = helixFeature.GetNextDisplayDimension(partDimension)
                             Loop
                         End If
 
-                        helixName = patternfeaturedefinition.name
-                        name_plane_cuttingOne = currentsketch.name
-                        move = part.Extension.SelectByID2(name_plane_cuttingOne, "SKETCH", 0, 0, 0, False, 1, objCallout, 0)  'Sketch selektiert
-                        move = part.Extension.SelectByID2(helixName, "REFERENCECURVES", 0, 0, 0, True, 2, objCallout, 0)
+                        helixName = helixFeature.name
+                        sketchName = currentsketch.name
+                        ok = part.Extension.SelectByID2(sketchName, "SKETCH", 0, 0, 0, False, 1, objCallout, 0)  'Sketch selektiert
+                        ok = part.Extension.SelectByID2(helixName, "REFERENCECURVES", 0, 0, 0, True, 2, objCallout, 0)
                         Selection = part.SelectionManager
 
                         part.FeatureManager.InsertCutSwept3(False, True, 0, False, False, 0, 0, False, 0, 0, 0, 0, False, True, 0, True)
 
                         myFeature = Selection.GetSelectedObject6(1, -1)
-                        name_plane_cuttingOne = lastsketch.name
+                        sketchName = lastsketch.name
 
-                        move = part.Extension.SelectByID2(name_plane_cuttingOne, "SKETCH", 0, 0, 0, False, 1, objCallout, 0)  'Sketch selektiert
+                        ok = part.Extension.SelectByID2(sketchName, "SKETCH", 0, 0, 0, False, 1, objCallout, 0)  'Sketch selektiert
                         part.BlankSketch()
                     Else
-                        pitchRadius = gear.p_x / 1000 * Abs(gear.z)
+                        helixPitch = gear.p_x / 1000 * Abs(gear.z)
                         If Not gear.schraegungsrichtung Then
                             helixRichtung = True
                         Else
@@ -1360,20 +1360,20 @@ Partial Module SW
                                 circlesketch.GetCenterPoint2.Select4(True, selectdata)
                                 part.SketchAddConstraints("sgFIXED")
                                 lastsketch = part.GetActiveSketch2
-                                thisBody = SWApp.ActiveDoc
+                                activeDoc = SWApp.ActiveDoc
                                 ' A short helix over auslauf1 for the start run-out, with both the
                                 ' direction and the hand flags inverted relative to the main
                                 ' helix.
-                                thisBody.InsertHelix(False, Not helixRichtung, 0, 0, 2, auslauf1, pitchRadius, 0, 0, winkel_wickeln)
+                                activeDoc.InsertHelix(False, Not helixRichtung, 0, 0, 2, auslauf1, helixPitch, 0, 0, winkel_wickeln)
 
-                                patternfeaturedefinition = Selection.GetSelectedObject6(1, -1)
-                                helixName = patternfeaturedefinition.name
-                                name_plane_cuttingOne = currentsketch.name
-                                move = part.Extension.SelectByID2(name_plane_cuttingOne, "SKETCH", 0, 0, 0, False, 1, objCallout, 0)
-                                move = part.Extension.SelectByID2(helixName, "REFERENCECURVES", 0, 0, 0, True, 2, objCallout, 0)
+                                helixFeature = Selection.GetSelectedObject6(1, -1)
+                                helixName = helixFeature.name
+                                sketchName = currentsketch.name
+                                ok = part.Extension.SelectByID2(sketchName, "SKETCH", 0, 0, 0, False, 1, objCallout, 0)
+                                ok = part.Extension.SelectByID2(helixName, "REFERENCECURVES", 0, 0, 0, True, 2, objCallout, 0)
                                 spiralFeature = part.FeatureManager.InsertCutSwept3(False, False, 3, False, False, 0, 0, False, 0, 0, 0, 0, False, True, 0, True)
-                                name_plane_cuttingOne = lastsketch.name
-                                move = part.Extension.SelectByID2(name_plane_cuttingOne, "SKETCH", 0, 0, 0, False, 1, objCallout, 0)
+                                sketchName = lastsketch.name
+                                ok = part.Extension.SelectByID2(sketchName, "SKETCH", 0, 0, 0, False, 1, objCallout, 0)
                                 part.BlankSketch()
 
                                 If fraeserRadius > 0 Then
@@ -1381,9 +1381,9 @@ Partial Module SW
                                         ' With tool_index 2 the spline starts from the y value of
                                         ' StartKonstruierteEvolvente; otherwise it starts from the
                                         ' middle FU point.
-                                        OffsetSplines.SpiralberechnungAnfangFuss(gear.StartKonstruierteEvolvente.y / 1000, pitchRadius, fraeserRadius, gear.schraegungsrichtung, offsetSpline, auslauf1, partfaktor * -1, matrix_index, selectbody)
+                                        OffsetSplines.SpiralberechnungAnfangFuss(gear.StartKonstruierteEvolvente.y / 1000, helixPitch, fraeserRadius, gear.schraegungsrichtung, offsetSpline, auslauf1, partfaktor * -1, matrix_index, selectbody)
                                     Else
-                                        OffsetSplines.SpiralberechnungAnfangFuss(gear.FUarray(gear.FUlength / 2).y / 1000, pitchRadius, fraeserRadius, gear.schraegungsrichtung, offsetSpline, auslauf1, partfaktor * -1, matrix_index, selectbody)
+                                        OffsetSplines.SpiralberechnungAnfangFuss(gear.FUarray(gear.FUlength / 2).y / 1000, helixPitch, fraeserRadius, gear.schraegungsrichtung, offsetSpline, auslauf1, partfaktor * -1, matrix_index, selectbody)
                                     End If
 
                                     ReDim splinePoints(offsetSpline.Length - 1)
@@ -1394,21 +1394,21 @@ Partial Module SW
                                     ' tooth profile.
                                     For idxSpline As Double = 0 To offsetSpline.Length / 3 - 1
                                         If matrix_index(0) = 0 Then
-                                            splinePoints(idxSpline * 3) = offsetSpline(idxSpline, 0) + vecauslauf(0)
+                                            splinePoints(idxSpline * 3) = offsetSpline(idxSpline, 0) + ursprung(0)
                                             splinePoints(idxSpline * 3 + 1) = offsetSpline(idxSpline, 1) + y_av
                                             splinePoints(idxSpline * 3 + 2) = offsetSpline(idxSpline, 2) + x_av * partfaktor
                                         ElseIf matrix_index(1) = 0 Then
                                             splinePoints(idxSpline * 3) = offsetSpline(idxSpline, 0) + x_av * partfaktor * -1
                                             splinePoints(idxSpline * 3 + 1) = offsetSpline(idxSpline, 1) + y_av
-                                            splinePoints(idxSpline * 3 + 2) = offsetSpline(idxSpline, 2) + vecauslauf(2)
+                                            splinePoints(idxSpline * 3 + 2) = offsetSpline(idxSpline, 2) + ursprung(2)
                                         ElseIf matrix_index(2) = 0 Then
                                             If selectbody Then
                                                 splinePoints(idxSpline * 3) = offsetSpline(idxSpline, 0) + x_av
-                                                splinePoints(idxSpline * 3 + 1) = offsetSpline(idxSpline, 1) + vecauslauf(1)
+                                                splinePoints(idxSpline * 3 + 1) = offsetSpline(idxSpline, 1) + ursprung(1)
                                                 splinePoints(idxSpline * 3 + 2) = offsetSpline(idxSpline, 2) + y_av * partfaktor
                                             Else
                                                 splinePoints(idxSpline * 3) = offsetSpline(idxSpline, 0) - x_av
-                                                splinePoints(idxSpline * 3 + 1) = offsetSpline(idxSpline, 1) - vecauslauf(1)
+                                                splinePoints(idxSpline * 3 + 1) = offsetSpline(idxSpline, 1) - ursprung(1)
                                                 splinePoints(idxSpline * 3 + 2) = offsetSpline(idxSpline, 2) + y_av * partfaktor * -1
                                             End If
                                         End If
@@ -1436,7 +1436,7 @@ Partial Module SW
 
                                     model_doc.SelectByID2(namePlaneVorne, "PLANE", 0, 0, 0, False, 0, objCallout, 0)
                                     part.SketchManager.InsertSketch(True)
-                                    skpatternfeature = part.GetActiveSketch2
+                                    sketchVorne = part.GetActiveSketch2
                                     faceArray = spiralFeature.GetFaces
                                     For Each faceVorne As Object In faceArray
                                         surfaceStart = faceVorne.GetSurface
@@ -1458,8 +1458,8 @@ Partial Module SW
                                     ' sketch. The loop below deletes the on-edge relations, so the
                                     ' sketch no longer refers to the spiral cut, which is
                                     ' suppressed and reordered right after the loft.
-                                    move = part.SketchManager.SketchUseEdge(True)
-                                    sketchSegmentArray = skpatternfeature.GetSketchSegments
+                                    ok = part.SketchManager.SketchUseEdge(True)
+                                    sketchSegmentArray = sketchVorne.GetSketchSegments
                                     For Each segmentVorne As SldWorks.SketchSegment In sketchSegmentArray
                                         segmentVorne.Select4(True, selectdata)
                                         part.SketchConstraintsDel(0, "sgOFFSETEDGE")
@@ -1477,17 +1477,17 @@ Partial Module SW
                                     ReDim profileVorne(anzahlProfile)
                                     For profilIndex As Integer = 0 To anzahlProfile - 1
                                         profilAnteil += profilSchritt
-                                        profileVorne(profilIndex) = OffsetSplines.profilErzeugenFraeser(part, matrix_index, pitchRadius, auslauf1, partfaktor * -1, profilAnteil, True, selectbody, vecauslauf, x_av, y_av)
+                                        profileVorne(profilIndex) = OffsetSplines.profilErzeugenFraeser(part, matrix_index, helixPitch, auslauf1, partfaktor * -1, profilAnteil, True, selectbody, ursprung, x_av, y_av)
                                     Next
                                     ' For the loft cut, the face sketch and the profiles take mark
                                     ' 1 and the 3D spline takes mark 2.
-                                    model_doc.SelectByID2(skpatternfeature.name, "SKETCH", 0, 0, 0, False, 1, objCallout, 0)
+                                    model_doc.SelectByID2(sketchVorne.name, "SKETCH", 0, 0, 0, False, 1, objCallout, 0)
                                     For profilIndex As Integer = 0 To anzahlProfile - 1
                                         model_doc.SelectByID2(profileVorne(profilIndex).name, "SKETCH", 0, 0, 0, True, 1, objCallout, 0)
                                     Next
                                     model_doc.SelectByID2(spiralpathsplines.name, "SKETCH", 0, 0, 0, True, 2, Nothing, 0)
                                     myfmr = part.FeatureManager
-                                    namePlaneVorneBody = myfmr.InsertCutBlend(False, True, False, 1, 0, 0, False, 0, 0, 0, True, True)
+                                    auslaufFeatureVorne = myfmr.InsertCutBlend(False, True, False, 1, 0, 0, False, 0, 0, 0, True, True)
 
                                     ' Order matters here: the spiral cut is suppressed, then moved
                                     ' behind the loft. The loft is patterned, and the spiral is
@@ -1496,9 +1496,9 @@ Partial Module SW
                                     ' cut is patterned on its own afterwards.
                                     part.Extension.SelectByID2(spiralFeature.name, "BODYFEATURE", 0, 0, 0, False, 0, Nothing, 0)
                                     part.EditSuppress2()
-                                    part.ReorderFeature(spiralFeature.name, namePlaneVorneBody.name)
-                                    move = part.Extension.SelectByID2(namePlaneVorneBody.name, "BODYFEATURE", 0, 0, 0, False, 4, Nothing, 0)
-                                    move = part.Extension.SelectByID2(axisStart.name, "AXIS", 0, 0, 0, True, 1, Nothing, 0)
+                                    part.ReorderFeature(spiralFeature.name, auslaufFeatureVorne.name)
+                                    ok = part.Extension.SelectByID2(auslaufFeatureVorne.name, "BODYFEATURE", 0, 0, 0, False, 4, Nothing, 0)
+                                    ok = part.Extension.SelectByID2(axisStart.name, "AXIS", 0, 0, 0, True, 1, Nothing, 0)
                                     part.ActivateSelectedFeature()
                                     myPattern = Nothing
                                     myfmr = part.FeatureManager
@@ -1511,37 +1511,37 @@ Partial Module SW
                                 End If
                                 ' The start spiral cut is patterned itself, behind the reordered
                                 ' loft pattern.
-                                move = part.Extension.SelectByID2(spiralFeature.name, "BODYFEATURE", 0, 0, 0, False, 4, Nothing, 0)
-                                move = part.Extension.SelectByID2(axisStart.name, "AXIS", 0, 0, 0, True, 1, Nothing, 0)
+                                ok = part.Extension.SelectByID2(spiralFeature.name, "BODYFEATURE", 0, 0, 0, False, 4, Nothing, 0)
+                                ok = part.Extension.SelectByID2(axisStart.name, "AXIS", 0, 0, 0, True, 1, Nothing, 0)
                                 part.ActivateSelectedFeature()
                                 myPattern = Nothing
                                 myfmr = part.FeatureManager
                                 myPattern = myfmr.FeatureCircularPattern2(anz_zaehne, 2 * Pi() / Abs(gear.z), False, "NULL", False)
                             ElseIf fraeserRadius > 0 Then
                                 If gear.tool_index = 2 Then
-                                    OffsetSplines.SpiralberechnungAnfangFuss(gear.StartKonstruierteEvolvente.y / 1000, pitchRadius, fraeserRadius, gear.schraegungsrichtung, offsetSpline, auslauf1, partfaktor * -1, matrix_index, selectbody)
+                                    OffsetSplines.SpiralberechnungAnfangFuss(gear.StartKonstruierteEvolvente.y / 1000, helixPitch, fraeserRadius, gear.schraegungsrichtung, offsetSpline, auslauf1, partfaktor * -1, matrix_index, selectbody)
                                 Else
-                                    OffsetSplines.SpiralberechnungAnfangFuss(gear.FUarray(gear.FUlength / 2).y / 1000, pitchRadius, fraeserRadius, gear.schraegungsrichtung, offsetSpline, auslauf1, partfaktor * -1, matrix_index, selectbody)
+                                    OffsetSplines.SpiralberechnungAnfangFuss(gear.FUarray(gear.FUlength / 2).y / 1000, helixPitch, fraeserRadius, gear.schraegungsrichtung, offsetSpline, auslauf1, partfaktor * -1, matrix_index, selectbody)
                                 End If
 
                                 ReDim splinePoints(offsetSpline.Length - 1)
                                 For idxSpline As Double = 0 To offsetSpline.Length / 3 - 1
                                     If matrix_index(0) = 0 Then
-                                        splinePoints(idxSpline * 3) = offsetSpline(idxSpline, 0) + vecauslauf(0)
+                                        splinePoints(idxSpline * 3) = offsetSpline(idxSpline, 0) + ursprung(0)
                                         splinePoints(idxSpline * 3 + 1) = offsetSpline(idxSpline, 1) + y_av
                                         splinePoints(idxSpline * 3 + 2) = offsetSpline(idxSpline, 2) + x_av * partfaktor
                                     ElseIf matrix_index(1) = 0 Then
                                         splinePoints(idxSpline * 3) = offsetSpline(idxSpline, 0) + x_av * partfaktor * -1
                                         splinePoints(idxSpline * 3 + 1) = offsetSpline(idxSpline, 1) + y_av
-                                        splinePoints(idxSpline * 3 + 2) = offsetSpline(idxSpline, 2) + vecauslauf(2)
+                                        splinePoints(idxSpline * 3 + 2) = offsetSpline(idxSpline, 2) + ursprung(2)
                                     ElseIf matrix_index(2) = 0 Then
                                         If selectbody Then
                                             splinePoints(idxSpline * 3) = offsetSpline(idxSpline, 0) + x_av
-                                            splinePoints(idxSpline * 3 + 1) = offsetSpline(idxSpline, 1) + vecauslauf(1)
+                                            splinePoints(idxSpline * 3 + 1) = offsetSpline(idxSpline, 1) + ursprung(1)
                                             splinePoints(idxSpline * 3 + 2) = offsetSpline(idxSpline, 2) + y_av * partfaktor
                                         Else
                                             splinePoints(idxSpline * 3) = offsetSpline(idxSpline, 0) - x_av
-                                            splinePoints(idxSpline * 3 + 1) = offsetSpline(idxSpline, 1) - vecauslauf(1)
+                                            splinePoints(idxSpline * 3 + 1) = offsetSpline(idxSpline, 1) - ursprung(1)
                                             splinePoints(idxSpline * 3 + 2) = offsetSpline(idxSpline, 2) + y_av * partfaktor * -1
                                         End If
                                     End If
@@ -1561,7 +1561,7 @@ Partial Module SW
                                 ReDim profileVorne(anzahlProfile)
                                 For profilIndex As Integer = 0 To anzahlProfile - 1
                                     profilAnteil += profilSchritt
-                                    profileVorne(profilIndex) = OffsetSplines.profilErzeugenFraeser(part, matrix_index, pitchRadius, auslauf1, partfaktor * -1, profilAnteil, True, selectbody, vecauslauf, x_av, y_av)
+                                    profileVorne(profilIndex) = OffsetSplines.profilErzeugenFraeser(part, matrix_index, helixPitch, auslauf1, partfaktor * -1, profilAnteil, True, selectbody, ursprung, x_av, y_av)
                                 Next
                                 model_doc.SelectByID2(currentsketch.name, "SKETCH", 0, 0, 0, False, 1, objCallout, 0)
                                 For profilIndex As Integer = 0 To anzahlProfile - 1
@@ -1569,10 +1569,10 @@ Partial Module SW
                                 Next
                                 model_doc.SelectByID2(spiralpathsplines.name, "SKETCH", 0, 0, 0, True, 2, Nothing, 0)
                                 myfmr = part.FeatureManager
-                                namePlaneVorneBody = myfmr.InsertCutBlend(False, True, False, 1, 0, 0, False, 0, 0, 0, True, True)
+                                auslaufFeatureVorne = myfmr.InsertCutBlend(False, True, False, 1, 0, 0, False, 0, 0, 0, True, True)
                                 part.ClearSelection2(True)
-                                move = part.Extension.SelectByID2(namePlaneVorneBody.name, "BODYFEATURE", 0, 0, 0, False, 4, Nothing, 0)
-                                move = part.Extension.SelectByID2(axisStart.name, "AXIS", 0, 0, 0, True, 1, Nothing, 0)
+                                ok = part.Extension.SelectByID2(auslaufFeatureVorne.name, "BODYFEATURE", 0, 0, 0, False, 4, Nothing, 0)
+                                ok = part.Extension.SelectByID2(axisStart.name, "AXIS", 0, 0, 0, True, 1, Nothing, 0)
                                 part.ActivateSelectedFeature()
                                 myPattern = Nothing
                                 myfmr = part.FeatureManager
@@ -1598,15 +1598,15 @@ Partial Module SW
                         circlesketch.GetCenterPoint2.Select4(True, selectdata)
                         part.SketchAddConstraints("sgFIXED")
                         lastsketch = part.GetActiveSketch2
-                        thisBody = SWApp.ActiveDoc
+                        activeDoc = SWApp.ActiveDoc
                         ' The main helix from the face is b + auslauf2 high, with no extra margin.
                         ' Example: b = 20 and auslauf2 = 0.004 give 0.024.
-                        thisBody.InsertHelix(True, helixRichtung, 0, 0, 2, gear.b / 1000 + auslauf2, pitchRadius, 0, 0, winkel_wickeln)
+                        activeDoc.InsertHelix(True, helixRichtung, 0, 0, 2, gear.b / 1000 + auslauf2, helixPitch, 0, 0, winkel_wickeln)
 
-                        patternfeaturedefinition = Selection.GetSelectedObject6(1, -1)
+                        helixFeature = Selection.GetSelectedObject6(1, -1)
 
-                        If Not patternfeaturedefinition Is Nothing Then
-                            partDimension = patternfeaturedefinition.GetFirstDisplayDimension
+                        If Not helixFeature Is Nothing Then
+                            partDimension = helixFeature.GetFirstDisplayDimension
                             Do While Not partDimension Is Nothing
                                 partDimensionDimension = partDimension.GetDimension
 
@@ -1617,46 +1617,46 @@ Partial Module SW
                                     partDimensionDimension.name = "eA_Pitch"
                                 End If
 
-                                partDimension = patternfeaturedefinition.GetNextDisplayDimension(partDimension)
+                                partDimension = helixFeature.GetNextDisplayDimension(partDimension)
                             Loop
                         End If
 
-                        helixName = patternfeaturedefinition.name
-                        name_plane_cuttingOne = currentsketch.name
-                        move = part.Extension.SelectByID2(name_plane_cuttingOne, "SKETCH", 0, 0, 0, False, 1, objCallout, 0)  'Sketch selektiert
-                        move = part.Extension.SelectByID2(helixName, "REFERENCECURVES", 0, 0, 0, True, 2, objCallout, 0)
+                        helixName = helixFeature.name
+                        sketchName = currentsketch.name
+                        ok = part.Extension.SelectByID2(sketchName, "SKETCH", 0, 0, 0, False, 1, objCallout, 0)  'Sketch selektiert
+                        ok = part.Extension.SelectByID2(helixName, "REFERENCECURVES", 0, 0, 0, True, 2, objCallout, 0)
                         myFeature = part.FeatureManager.InsertCutSwept3(False, True, 0, False, False, 0, 0, False, 0, 0, 0, 0, False, True, 0, True)
-                        name_plane_cuttingOne = lastsketch.name
-                        move = part.Extension.SelectByID2(name_plane_cuttingOne, "SKETCH", 0, 0, 0, False, 1, objCallout, 0)  'Sketch selektiert
+                        sketchName = lastsketch.name
+                        ok = part.Extension.SelectByID2(sketchName, "SKETCH", 0, 0, 0, False, 1, objCallout, 0)  'Sketch selektiert
                         part.BlankSketch()
 
                         If auslaufEnde And fraeserRadius > 0 Then
                             If gear.tool_index = 2 Then
                                 ' The end spline uses the full length b + auslauf2 and partfaktor
                                 ' without negation.
-                                OffsetSplines.SpiralberechnungEndeFuss(gear.StartKonstruierteEvolvente.y / 1000, pitchRadius, fraeserRadius, gear.schraegungsrichtung, offsetSpline, gear.b / 1000 + auslauf2, partfaktor, matrix_index, selectbody)
+                                OffsetSplines.SpiralberechnungEndeFuss(gear.StartKonstruierteEvolvente.y / 1000, helixPitch, fraeserRadius, gear.schraegungsrichtung, offsetSpline, gear.b / 1000 + auslauf2, partfaktor, matrix_index, selectbody)
                             Else
-                                OffsetSplines.SpiralberechnungEndeFuss(gear.FUarray(gear.FUlength / 2).y / 1000, pitchRadius, fraeserRadius, gear.schraegungsrichtung, offsetSpline, gear.b / 1000 + auslauf2, partfaktor, matrix_index, selectbody)
+                                OffsetSplines.SpiralberechnungEndeFuss(gear.FUarray(gear.FUlength / 2).y / 1000, helixPitch, fraeserRadius, gear.schraegungsrichtung, offsetSpline, gear.b / 1000 + auslauf2, partfaktor, matrix_index, selectbody)
                             End If
 
                             ReDim splinePoints(offsetSpline.Length - 1)
                             For idxSpline As Double = 0 To offsetSpline.Length / 3 - 1
                                 If matrix_index(0) = 0 Then
-                                    splinePoints(idxSpline * 3) = offsetSpline(idxSpline, 0) + vecauslauf(0)
+                                    splinePoints(idxSpline * 3) = offsetSpline(idxSpline, 0) + ursprung(0)
                                     splinePoints(idxSpline * 3 + 1) = offsetSpline(idxSpline, 1) + y_av
                                     splinePoints(idxSpline * 3 + 2) = offsetSpline(idxSpline, 2) + x_av * partfaktor
                                 ElseIf matrix_index(1) = 0 Then
                                     splinePoints(idxSpline * 3) = offsetSpline(idxSpline, 0) + x_av * partfaktor * -1
                                     splinePoints(idxSpline * 3 + 1) = offsetSpline(idxSpline, 1) + y_av
-                                    splinePoints(idxSpline * 3 + 2) = offsetSpline(idxSpline, 2) + vecauslauf(2)
+                                    splinePoints(idxSpline * 3 + 2) = offsetSpline(idxSpline, 2) + ursprung(2)
                                 ElseIf matrix_index(2) = 0 Then
                                     If selectbody Then
                                         splinePoints(idxSpline * 3) = offsetSpline(idxSpline, 0) + x_av
-                                        splinePoints(idxSpline * 3 + 1) = offsetSpline(idxSpline, 1) + vecauslauf(1)
+                                        splinePoints(idxSpline * 3 + 1) = offsetSpline(idxSpline, 1) + ursprung(1)
                                         splinePoints(idxSpline * 3 + 2) = offsetSpline(idxSpline, 2) + y_av * partfaktor
                                     Else
                                         splinePoints(idxSpline * 3) = offsetSpline(idxSpline, 0) - x_av
-                                        splinePoints(idxSpline * 3 + 1) = offsetSpline(idxSpline, 1) - vecauslauf(1)
+                                        splinePoints(idxSpline * 3 + 1) = offsetSpline(idxSpline, 1) - ursprung(1)
                                         splinePoints(idxSpline * 3 + 2) = offsetSpline(idxSpline, 2) + y_av * partfaktor * -1
                                     End If
                                 End If
@@ -1680,7 +1680,7 @@ Partial Module SW
 
                             model_doc.SelectByID2(namePlaneHinten, "PLANE", 0, 0, 0, False, 0, objCallout, 0)
                             part.SketchManager.InsertSketch(True)
-                            skpatternfeatureHinten = part.GetActiveSketch2
+                            sketchHinten = part.GetActiveSketch2
                             ' The back face is searched on the main helical cut, not on a spiral
                             ' cut.
                             faceArray = myFeature.GetFaces
@@ -1697,7 +1697,7 @@ Partial Module SW
                                 End If
                             Next
                             part.SketchManager.SketchUseEdge(True)
-                            sketchSegmentArray = skpatternfeatureHinten.GetSketchSegments
+                            sketchSegmentArray = sketchHinten.GetSketchSegments
                             For Each segmentHinten As SldWorks.SketchSegment In sketchSegmentArray
                                 segmentHinten.Select4(True, selectdata)
                                 part.SketchConstraintsDel(0, "sgOFFSETEDGE")
@@ -1712,15 +1712,15 @@ Partial Module SW
                                 profilAnteil += profilSchritt
                                 ' End profiles are built with False and with partfaktor not
                                 ' negated, the mirror of the start profiles.
-                                profileHinten(profilIndex) = OffsetSplines.profilErzeugenFraeser(part, matrix_index, pitchRadius, gear.b / 1000 + auslauf2, partfaktor, profilAnteil, False, selectbody, vecauslauf, x_av, y_av)
+                                profileHinten(profilIndex) = OffsetSplines.profilErzeugenFraeser(part, matrix_index, helixPitch, gear.b / 1000 + auslauf2, partfaktor, profilAnteil, False, selectbody, ursprung, x_av, y_av)
                             Next
-                            model_doc.SelectByID2(skpatternfeatureHinten.name, "SKETCH", 0, 0, 0, False, 1, objCallout, 0)
+                            model_doc.SelectByID2(sketchHinten.name, "SKETCH", 0, 0, 0, False, 1, objCallout, 0)
                             For profilIndex As Integer = 0 To anzahlProfile - 1
                                 model_doc.SelectByID2(profileHinten(profilIndex).name, "SKETCH", 0, 0, 0, True, 1, objCallout, 0)
                             Next
                             model_doc.SelectByID2(spiralpathsplines.name, "SKETCH", 0, 0, 0, True, 2, Nothing, 0)
                             myfmr = part.FeatureManager
-                            namePlaneHintenBody = myfmr.InsertCutBlend(False, True, False, 1, 0, 0, False, 0, 0, 0, True, True)
+                            auslaufFeatureHinten = myfmr.InsertCutBlend(False, True, False, 1, 0, 0, False, 0, 0, 0, True, True)
                         End If
                     End If
 
@@ -1728,17 +1728,17 @@ Partial Module SW
 
                     ' VB evaluates And before Or here. A new part, or an existing one without any
                     ' run-out, patterns the sweep directly.
-                    If Bodyselect1Done Or Not auslaufAnfang And Not auslaufEnde Then
-                        If Bodyselect1Done Then
-                            axisStart = getaxis(part, axisFirstEnd, axisSecondEnd)
+                    If newBlank Or Not auslaufAnfang And Not auslaufEnde Then
+                        If newBlank Then
+                            axisStart = getaxis(part, axisPlane1_name, axisPlane2_name)
                         End If
-                        move = part.Extension.SelectByID2(myFeature.name, "BODYFEATURE", 0, 0, 0, False, 4, Nothing, 0)
-                        move = part.Extension.SelectByID2(axisStart.name, "AXIS", 0, 0, 0, True, 1, Nothing, 0)
+                        ok = part.Extension.SelectByID2(myFeature.name, "BODYFEATURE", 0, 0, 0, False, 4, Nothing, 0)
+                        ok = part.Extension.SelectByID2(axisStart.name, "AXIS", 0, 0, 0, True, 1, Nothing, 0)
                         part.ActivateSelectedFeature()
                         ' FlipDirection is True here and False in the other pattern calls.
                         myPattern = part.FeatureManager.FeatureCircularPattern2(anz_zaehne, 2 * Pi() / Abs(gear.z), True, "NULL", False)
                         setbacktgltempaxis(part)  'temp Achse löschen
-                        move = part.Extension.SelectByID2(axisStart.name, "AXIS", 0, 0, 0, True, 2, Nothing, 0)
+                        ok = part.Extension.SelectByID2(axisStart.name, "AXIS", 0, 0, 0, True, 2, Nothing, 0)
                         ' Hides the axis after it has served the pattern.
                         part.BlankRefGeom()
                         part.ClearSelection2(True)
@@ -1770,9 +1770,9 @@ Partial Module SW
                             ' end run-out. The main helical cut is moved behind the loft and then
                             ' behind the loft's pattern, and only after that is it patterned
                             ' itself.
-                            part.ReorderFeature(myFeature.name, namePlaneHintenBody.name)
-                            move = part.Extension.SelectByID2(namePlaneHintenBody.name, "BODYFEATURE", 0, 0, 0, False, 4, Nothing, 0)
-                            move = part.Extension.SelectByID2(axisStart.name, "AXIS", 0, 0, 0, True, 1, Nothing, 0)
+                            part.ReorderFeature(myFeature.name, auslaufFeatureHinten.name)
+                            ok = part.Extension.SelectByID2(auslaufFeatureHinten.name, "BODYFEATURE", 0, 0, 0, False, 4, Nothing, 0)
+                            ok = part.Extension.SelectByID2(axisStart.name, "AXIS", 0, 0, 0, True, 1, Nothing, 0)
                             part.ActivateSelectedFeature()
 
                             myPattern = Nothing
@@ -1785,8 +1785,8 @@ Partial Module SW
                             part.Extension.SelectByID2(myFeature.name, "BODYFEATURE", 0, 0, 0, False, 0, Nothing, 0)
                             part.EditUnsuppress2()
                         End If
-                        move = part.Extension.SelectByID2(myFeature.name, "BODYFEATURE", 0, 0, 0, False, 4, Nothing, 0)
-                        move = part.Extension.SelectByID2(axisStart.name, "AXIS", 0, 0, 0, True, 1, Nothing, 0)
+                        ok = part.Extension.SelectByID2(myFeature.name, "BODYFEATURE", 0, 0, 0, False, 4, Nothing, 0)
+                        ok = part.Extension.SelectByID2(axisStart.name, "AXIS", 0, 0, 0, True, 1, Nothing, 0)
                         part.ActivateSelectedFeature()
                         myPattern = Nothing
                         myfmr = part.FeatureManager
@@ -1817,10 +1817,10 @@ Partial Module SW
             End If
 
             'bei neuem Part mit Innendurchmesser Bohrung schneiden
-            If gear.Innendurchmesser <> 0 And gear.z > 0 And Bodyselect1Done Then
+            If gear.Innendurchmesser <> 0 And gear.z > 0 And newBlank Then
                 ' Only new external gears get a through-all bore. Internal gears already got eA_di
                 ' from their ring circle.
-                move = model_doc.SelectByID2(planeFirstEnd_name, "PLANE", 0, 0, 0, False, 0, objCallout, 0)
+                ok = model_doc.SelectByID2(planeFirstEnd_name, "PLANE", 0, 0, 0, False, 0, objCallout, 0)
                 part.SketchManager.InsertSketch(True)
                 part.SketchManager.CreateCircleByRadius(0, 0, 0, gear.Innendurchmesser / 2000)
                 part.AddDimension2(0, gear.Innendurchmesser / 2000, gear.Innendurchmesser / 2000)
@@ -1888,9 +1888,9 @@ Partial Module SW
             selectedFeature = Nothing
         End If
 
-        If Not proe_nebenmodell Is Nothing Then
-            If Runtime.InteropServices.Marshal.IsComObject(proe_nebenmodell) Then Runtime.InteropServices.Marshal.ReleaseComObject(proe_nebenmodell)
-            proe_nebenmodell = Nothing
+        If Not selectedEntity Is Nothing Then
+            If Runtime.InteropServices.Marshal.IsComObject(selectedEntity) Then Runtime.InteropServices.Marshal.ReleaseComObject(selectedEntity)
+            selectedEntity = Nothing
         End If
 
         If Not tgl_AttrParam Is Nothing Then
@@ -1908,9 +1908,9 @@ Partial Module SW
             myBauteil = Nothing
         End If
 
-        If Not partGear Is Nothing Then
-            If Runtime.InteropServices.Marshal.IsComObject(partGear) Then Runtime.InteropServices.Marshal.ReleaseComObject(partGear)
-            partGear = Nothing
+        If Not feat Is Nothing Then
+            If Runtime.InteropServices.Marshal.IsComObject(feat) Then Runtime.InteropServices.Marshal.ReleaseComObject(feat)
+            feat = Nothing
         End If
 
         If Not dimensionDA Is Nothing Then
@@ -1968,14 +1968,14 @@ Partial Module SW
             partDimensionDimension = Nothing
         End If
 
-        If Not moVector Is Nothing Then
-            If Runtime.InteropServices.Marshal.IsComObject(moVector) Then Runtime.InteropServices.Marshal.ReleaseComObject(moVector)
-            moVector = Nothing
+        If Not mathUtil Is Nothing Then
+            If Runtime.InteropServices.Marshal.IsComObject(mathUtil) Then Runtime.InteropServices.Marshal.ReleaseComObject(mathUtil)
+            mathUtil = Nothing
         End If
 
-        If Not mathPointxAxis Is Nothing Then
-            If Runtime.InteropServices.Marshal.IsComObject(mathPointxAxis) Then Runtime.InteropServices.Marshal.ReleaseComObject(mathPointxAxis)
-            mathPointxAxis = Nothing
+        If Not mathPointzAxis Is Nothing Then
+            If Runtime.InteropServices.Marshal.IsComObject(mathPointzAxis) Then Runtime.InteropServices.Marshal.ReleaseComObject(mathPointzAxis)
+            mathPointzAxis = Nothing
         End If
 
         If Not mathPointorigin Is Nothing Then
@@ -2008,9 +2008,9 @@ Partial Module SW
             transformedPlane = Nothing
         End If
 
-        If Not featureBodyAuslauf Is Nothing Then
-            If Runtime.InteropServices.Marshal.IsComObject(featureBodyAuslauf) Then Runtime.InteropServices.Marshal.ReleaseComObject(featureBodyAuslauf)
-            featureBodyAuslauf = Nothing
+        If Not faceFeature Is Nothing Then
+            If Runtime.InteropServices.Marshal.IsComObject(faceFeature) Then Runtime.InteropServices.Marshal.ReleaseComObject(faceFeature)
+            faceFeature = Nothing
         End If
 
         If Not currentsketch Is Nothing Then
@@ -2023,24 +2023,24 @@ Partial Module SW
             myFeature = Nothing
         End If
 
-        If Not skpatternfeature Is Nothing Then
-            If Runtime.InteropServices.Marshal.IsComObject(skpatternfeature) Then Runtime.InteropServices.Marshal.ReleaseComObject(skpatternfeature)
-            skpatternfeature = Nothing
+        If Not sketchVorne Is Nothing Then
+            If Runtime.InteropServices.Marshal.IsComObject(sketchVorne) Then Runtime.InteropServices.Marshal.ReleaseComObject(sketchVorne)
+            sketchVorne = Nothing
         End If
 
-        If Not namePlaneVorneBody Is Nothing Then
-            If Runtime.InteropServices.Marshal.IsComObject(namePlaneVorneBody) Then Runtime.InteropServices.Marshal.ReleaseComObject(namePlaneVorneBody)
-            namePlaneVorneBody = Nothing
+        If Not auslaufFeatureVorne Is Nothing Then
+            If Runtime.InteropServices.Marshal.IsComObject(auslaufFeatureVorne) Then Runtime.InteropServices.Marshal.ReleaseComObject(auslaufFeatureVorne)
+            auslaufFeatureVorne = Nothing
         End If
 
-        If Not skpatternfeatureHinten Is Nothing Then
-            If Runtime.InteropServices.Marshal.IsComObject(skpatternfeatureHinten) Then Runtime.InteropServices.Marshal.ReleaseComObject(skpatternfeatureHinten)
-            skpatternfeatureHinten = Nothing
+        If Not sketchHinten Is Nothing Then
+            If Runtime.InteropServices.Marshal.IsComObject(sketchHinten) Then Runtime.InteropServices.Marshal.ReleaseComObject(sketchHinten)
+            sketchHinten = Nothing
         End If
 
-        If Not namePlaneHintenBody Is Nothing Then
-            If Runtime.InteropServices.Marshal.IsComObject(namePlaneHintenBody) Then Runtime.InteropServices.Marshal.ReleaseComObject(namePlaneHintenBody)
-            namePlaneHintenBody = Nothing
+        If Not auslaufFeatureHinten Is Nothing Then
+            If Runtime.InteropServices.Marshal.IsComObject(auslaufFeatureHinten) Then Runtime.InteropServices.Marshal.ReleaseComObject(auslaufFeatureHinten)
+            auslaufFeatureHinten = Nothing
         End If
 
         If Not myPattern Is Nothing Then
@@ -2063,14 +2063,14 @@ Partial Module SW
             lastsketch = Nothing
         End If
 
-        If Not thisBody Is Nothing Then
-            If Runtime.InteropServices.Marshal.IsComObject(thisBody) Then Runtime.InteropServices.Marshal.ReleaseComObject(thisBody)
-            thisBody = Nothing
+        If Not activeDoc Is Nothing Then
+            If Runtime.InteropServices.Marshal.IsComObject(activeDoc) Then Runtime.InteropServices.Marshal.ReleaseComObject(activeDoc)
+            activeDoc = Nothing
         End If
 
-        If Not patternfeaturedefinition Is Nothing Then
-            If Runtime.InteropServices.Marshal.IsComObject(patternfeaturedefinition) Then Runtime.InteropServices.Marshal.ReleaseComObject(patternfeaturedefinition)
-            patternfeaturedefinition = Nothing
+        If Not helixFeature Is Nothing Then
+            If Runtime.InteropServices.Marshal.IsComObject(helixFeature) Then Runtime.InteropServices.Marshal.ReleaseComObject(helixFeature)
+            helixFeature = Nothing
         End If
 
         If Not spiralFeature Is Nothing Then
