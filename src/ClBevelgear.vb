@@ -407,9 +407,9 @@ Class ClBevelgear
         Dim punkteNode1 As XmlNode
         Dim countNoParallelPunkte As Short
         Dim actPoint As Point3D
-        Dim actoPunkteArray() As Point3D = Nothing
+        Dim punkteArray() As Point3D = Nothing
         Dim lastPoint As Point3D = Nothing
-        Dim firstPoint As Point3D = Nothing
+        Dim lastReadPoint As Point3D = Nothing
         countNoParallelPunkte = 0
         For Index1PunkteElement2 As Integer = 0 To punkteNodeList.Count - 1
             punkteNode1 = punkteNodeList.Item(Index1PunkteElement2)
@@ -433,40 +433,40 @@ Class ClBevelgear
                 If Index1PunkteElement2 = (punkteNodeList.Count - 1) Then
                     If parallel = False Then 'letzter Punkt kann parallel sein zum ersten
                         lastPoint = actPoint
-                        ReDim Preserve actoPunkteArray(countNoParallelPunkte)
+                        ReDim Preserve punkteArray(countNoParallelPunkte)
 
-                        actoPunkteArray(countNoParallelPunkte) = actPoint
+                        punkteArray(countNoParallelPunkte) = actPoint
                         ' More than 32767 kept points overflow the Short counter. The exception is
                         ' caught in SetData.
                         countNoParallelPunkte = CShort(countNoParallelPunkte + 1)
                     Else
-                        actoPunkteArray(countNoParallelPunkte - 1) = actPoint
+                        punkteArray(countNoParallelPunkte - 1) = actPoint
                     End If
                 Else
                     If parallel = False Then
                         lastPoint = actPoint
-                        ReDim Preserve actoPunkteArray(countNoParallelPunkte)
-                        actoPunkteArray(countNoParallelPunkte) = actPoint
+                        ReDim Preserve punkteArray(countNoParallelPunkte)
+                        punkteArray(countNoParallelPunkte) = actPoint
                         countNoParallelPunkte = CShort(countNoParallelPunkte + 1)
 
                     End If
                 End If
-                ' This is overwritten on every point, so after the loop firstPoint holds the last
+                ' This is overwritten on every point, so after the loop lastReadPoint holds the last
                 ' point read.
-                firstPoint = actPoint
+                lastReadPoint = actPoint
             End If
         Next
-        If Not actoPunkteArray Is Nothing Then
+        If Not punkteArray Is Nothing Then
             ' A single kept point is padded to two entries by repeating the last point read.
             ' Example: one point P gives P, P.
-            If actoPunkteArray.Length < 2 Then
-                ReDim Preserve actoPunkteArray(1)
-                actoPunkteArray(countNoParallelPunkte) = firstPoint
-            ElseIf actoPunkteArray(countNoParallelPunkte - 1) Is firstPoint = False Then
-                actoPunkteArray(countNoParallelPunkte - 1) = firstPoint
+            If punkteArray.Length < 2 Then
+                ReDim Preserve punkteArray(1)
+                punkteArray(countNoParallelPunkte) = lastReadPoint
+            ElseIf punkteArray(countNoParallelPunkte - 1) Is lastReadPoint = False Then
+                punkteArray(countNoParallelPunkte - 1) = lastReadPoint
             End If
         End If
-        createPoint3DArray = actoPunkteArray
+        createPoint3DArray = punkteArray
     End Function
 
 End Class

@@ -135,24 +135,24 @@ Module OffsetSplines
         ' prozent 0.5 give 0.0005.
         seitenS = (fraeserRadius - newR) * prozent
 
-        Dim aha As Double
-        Dim tannzwerg As Double
+        Dim radiusVerhaeltnis As Double
+        Dim halbeSehne As Double
         Dim seiteAgegenWinkel As Double
 
-        ' aha only rescales, so tannzwerg ends up as newR * prozent. With newR = 0 and a positive
-        ' fraeserRadius, aha is infinite and tannzwerg is 0, so the sag below is 0.
-        aha = fraeserRadius / newR
-        tannzwerg = fraeserRadius * prozent
-        tannzwerg = tannzwerg / aha
+        ' radiusVerhaeltnis only rescales, so halbeSehne ends up as newR * prozent. With newR = 0 and a positive
+        ' fraeserRadius, radiusVerhaeltnis is infinite and halbeSehne is 0, so the sag below is 0.
+        radiusVerhaeltnis = fraeserRadius / newR
+        halbeSehne = fraeserRadius * prozent
+        halbeSehne = halbeSehne / radiusVerhaeltnis
 
         ' The clamp keeps the square root argument from going negative when prozent is above 1.
-        If tannzwerg > newR Then
-            tannzwerg = newR
+        If halbeSehne > newR Then
+            halbeSehne = newR
         End If
 
-        seiteAgegenWinkel = Math.Sqrt(newR * newR - tannzwerg * tannzwerg)
-        ' This is the sag of a circle of radius newR at chord half-length tannzwerg: 0 at prozent
-        ' 0 and newR at prozent 1. Example: newR 0.004 and prozent 0.6 give tannzwerg 0.0024, root
+        seiteAgegenWinkel = Math.Sqrt(newR * newR - halbeSehne * halbeSehne)
+        ' This is the sag of a circle of radius newR at chord half-length halbeSehne: 0 at prozent
+        ' 0 and newR at prozent 1. Example: newR 0.004 and prozent 0.6 give halbeSehne 0.0024, root
         ' 0.0032 and sag 0.0008.
         seiteAgegenWinkel = newR - seiteAgegenWinkel
 
@@ -305,17 +305,17 @@ Module OffsetSplines
     Function profilErzeugenFraeser(ByRef part As SldWorks.ModelDoc2, ByRef richtungsArray() As Integer, ByRef helPitch As Double, ByRef auslauf As Double, ByRef richtung As Double, ByRef prozent As Double, ByRef anfang As Boolean, ByRef isFace As Boolean, ByRef ursprung() As Double, ByRef rootX As Double, ByRef rootY As Double) As SldWorks.Sketch
         Dim Selection As SldWorks.SelectData
         Dim sketch1 As SldWorks.Sketch 'nutzung als Skizze
-        Dim [const] As SldWorks.Sketch
+        Dim profilSkizze As SldWorks.Sketch
         Dim point As Object 'punkt
         Dim i As Integer
-        Dim isCallout As SldWorks.Callout 'callout spline
-        Dim CallName As String
+        Dim callout As SldWorks.Callout 'callout spline
+        Dim ebenenName As String
         Dim Spl(5) As SldWorks.SketchSpline
         Dim newArray() As Double
         Dim array() As Double
 
-        CallName = "" 'Namen des Callouts initialisieren
-        isCallout = Nothing
+        ebenenName = "" 'Namen des Callouts initialisieren
+        callout = Nothing
         '----------------------------------------------------------------------  
 
         part.SketchManager.Insert3DSketch(True)
@@ -475,17 +475,17 @@ Module OffsetSplines
         Spl(5).GetPoints2(0).Select4(True, Selection)
         Spl(2).GetPoints2(Spl(2).GetPointCount / 2).Select4(True, Selection)
 
-        CallName = part.CreatePlaneThru3Points3(True).name
+        ebenenName = part.CreatePlaneThru3Points3(True).name
 
         ' AddToDB = True adds sketch entities straight to the database, without snapping or
         ' inference. It is switched back off after the 2D sketch is closed.
         part.SketchManager.AddToDB = True
-        part.Extension.SelectByID2(CallName, "PLANE", 0, 0, 0, False, 0, isCallout, 0)  'select objekt in this case plane
+        part.Extension.SelectByID2(ebenenName, "PLANE", 0, 0, 0, False, 0, callout, 0)  'select objekt in this case plane
         part.SketchManager.InsertSketch(True)
 
         ' The sketch is taken while it is still open; after the second InsertSketch call it is no
         ' longer active.
-        [const] = part.GetActiveSketch2()
+        profilSkizze = part.GetActiveSketch2()
         part.ClearSelection2(True)
 
         'Übernahme der erstellten Splines in die neue Skizze
@@ -509,7 +509,7 @@ Module OffsetSplines
         part.EditSuppress2()
         part.ClearSelection2(True)
 
-        Return [const]
+        Return profilSkizze
     End Function
 
     'Funktion der Fräskontur, zum Spirale erzeugen, gibt pfadArray aus
@@ -519,7 +519,7 @@ Module OffsetSplines
         Dim schritt As Double = 0
         Dim f0 As Double
         Dim f1 As Double
-        Dim grafDigb As Double
+        Dim halbeSteigung As Double
         Dim linkeZahnkanten As Double
         Dim stepx As Double
         Dim index As Integer
@@ -539,9 +539,9 @@ Module OffsetSplines
             f0 = (breite + auslauf) / helPitch
             schritt = 0
             f1 = 2 * f0
-            ' grafDigb reduces to helPitch / 2, so schritt * PI is a full turn per helPitch and
+            ' halbeSteigung reduces to helPitch / 2, so schritt * PI is a full turn per helPitch and
             ' the axial value is index / skalaF * richtung. A helPitch of 0 makes every row NaN.
-            grafDigb = (breite + auslauf) / f1
+            halbeSteigung = (breite + auslauf) / f1
 
             ' The Integer assignment rounds to nearest; e.g. breite 0.005 plus auslauf 0.0123 give
             ' 17.3, so 17, and then 18 rows. Math.Floor applied to an Integer changes nothing.
@@ -559,51 +559,51 @@ Module OffsetSplines
             ' schraeg flips the sign of the second coordinate, which sets the hand of the helix.
             If schraeg = True Then
                 For index = 0 To index2 - 1
-                    schritt = 1 / grafDigb * index / skalaF
-                    pfadArray(index, richtungsArray(0)) = grafDigb * schritt * richtung
+                    schritt = 1 / halbeSteigung * index / skalaF
+                    pfadArray(index, richtungsArray(0)) = halbeSteigung * schritt * richtung
                     pfadArray(index, richtungsArray(1)) = radius * Math.Sin(schritt * Math.PI)
                     pfadArray(index, richtungsArray(2)) = radius * Math.Cos(schritt * Math.PI)
                 Next
 
-                schritt = 1 / grafDigb * auslauf
-                pfadArray(index2, richtungsArray(0)) = grafDigb * schritt * richtung
+                schritt = 1 / halbeSteigung * auslauf
+                pfadArray(index2, richtungsArray(0)) = halbeSteigung * schritt * richtung
                 pfadArray(index2, richtungsArray(1)) = radius * Math.Sin(schritt * Math.PI)
                 pfadArray(index2, richtungsArray(2)) = radius * Math.Cos(schritt * Math.PI)
 
                 For index = index2 + 1 To anzahlSchritte - 2
-                    schritt = 1 / grafDigb * index / skalaF
-                    pfadArray(index, richtungsArray(0)) = grafDigb * schritt * richtung
+                    schritt = 1 / halbeSteigung * index / skalaF
+                    pfadArray(index, richtungsArray(0)) = halbeSteigung * schritt * richtung
                     pfadArray(index, richtungsArray(1)) = radius * Math.Sin(schritt * Math.PI)
                     pfadArray(index, richtungsArray(2)) = radius * Math.Cos(schritt * Math.PI)
                 Next
 
-                schritt = 1 / grafDigb * (auslauf + breite)
-                pfadArray(anzahlSchritte - 1, richtungsArray(0)) = grafDigb * schritt * richtung
+                schritt = 1 / halbeSteigung * (auslauf + breite)
+                pfadArray(anzahlSchritte - 1, richtungsArray(0)) = halbeSteigung * schritt * richtung
                 pfadArray(anzahlSchritte - 1, richtungsArray(1)) = radius * Math.Sin(schritt * Math.PI)
                 pfadArray(anzahlSchritte - 1, richtungsArray(2)) = radius * Math.Cos(schritt * Math.PI)
 
             Else
                 For index = 0 To index2 - 1
-                    schritt = 1 / grafDigb * index / skalaF
-                    pfadArray(index, richtungsArray(0)) = grafDigb * schritt * richtung
+                    schritt = 1 / halbeSteigung * index / skalaF
+                    pfadArray(index, richtungsArray(0)) = halbeSteigung * schritt * richtung
                     pfadArray(index, richtungsArray(1)) = radius * Math.Sin(schritt * Math.PI) * -1
                     pfadArray(index, richtungsArray(2)) = radius * Math.Cos(schritt * Math.PI)
                 Next
 
-                schritt = 1 / grafDigb * auslauf
-                pfadArray(index2, richtungsArray(0)) = grafDigb * schritt * richtung
+                schritt = 1 / halbeSteigung * auslauf
+                pfadArray(index2, richtungsArray(0)) = halbeSteigung * schritt * richtung
                 pfadArray(index2, richtungsArray(1)) = radius * Math.Sin(schritt * Math.PI) * -1
                 pfadArray(index2, richtungsArray(2)) = radius * Math.Cos(schritt * Math.PI)
 
                 For index = index2 + 1 To anzahlSchritte - 2
-                    schritt = 1 / grafDigb * index / skalaF
-                    pfadArray(index, richtungsArray(0)) = grafDigb * schritt * richtung
+                    schritt = 1 / halbeSteigung * index / skalaF
+                    pfadArray(index, richtungsArray(0)) = halbeSteigung * schritt * richtung
                     pfadArray(index, richtungsArray(1)) = radius * Math.Sin(schritt * Math.PI) * -1
                     pfadArray(index, richtungsArray(2)) = radius * Math.Cos(schritt * Math.PI)
                 Next
 
-                schritt = 1 / grafDigb * (auslauf + breite)
-                pfadArray(anzahlSchritte - 1, richtungsArray(0)) = grafDigb * schritt * richtung
+                schritt = 1 / halbeSteigung * (auslauf + breite)
+                pfadArray(anzahlSchritte - 1, richtungsArray(0)) = halbeSteigung * schritt * richtung
                 pfadArray(anzahlSchritte - 1, richtungsArray(1)) = radius * Math.Sin(schritt * Math.PI) * -1
                 pfadArray(anzahlSchritte - 1, richtungsArray(2)) = radius * Math.Cos(schritt * Math.PI)
             End If
@@ -648,7 +648,7 @@ Module OffsetSplines
                 If stepx > breite Then
                     stepx = breite
                 End If
-                linkeZahnkanten = Math.Sqrt(CType(breite * breite - stepx * stepx, Double))
+                linkeZahnkanten = Math.Sqrt(breite * breite - stepx * stepx)
                 ' This traces an arc of radius breite: 0 at index2 and breite at the end. Example:
                 ' breite 0.005 and stepx 0.003 give root 0.004 and offset 0.001.
                 linkeZahnkanten = breite - linkeZahnkanten
@@ -710,8 +710,8 @@ Module OffsetSplines
             f0 = breite / helPitch
             schritt = 0
             f1 = 2 * f0
-            ' With breite 0, grafDigb is 0/0 and all rows become NaN.
-            grafDigb = breite / f1
+            ' With breite 0, halbeSteigung is 0/0 and all rows become NaN.
+            halbeSteigung = breite / f1
 
             ' Here Math.Floor acts on the Double, so the count is truly floored: breite 0.0057
             ' gives 6 rows.
@@ -722,28 +722,28 @@ Module OffsetSplines
             If schraeg = True Then
 
                 For index = 0 To anzahlSchritte - 2
-                    schritt = 1 / grafDigb * index / skalaF
-                    pfadArray(index, richtungsArray(0)) = grafDigb * schritt * richtung
+                    schritt = 1 / halbeSteigung * index / skalaF
+                    pfadArray(index, richtungsArray(0)) = halbeSteigung * schritt * richtung
                     pfadArray(index, richtungsArray(1)) = radius * Math.Sin((schritt) * Math.PI)
                     pfadArray(index, richtungsArray(2)) = radius * Math.Cos((schritt) * Math.PI)
                 Next
 
-                schritt = 1 / grafDigb * breite
-                pfadArray(anzahlSchritte - 1, richtungsArray(0)) = grafDigb * schritt * richtung
+                schritt = 1 / halbeSteigung * breite
+                pfadArray(anzahlSchritte - 1, richtungsArray(0)) = halbeSteigung * schritt * richtung
                 pfadArray(anzahlSchritte - 1, richtungsArray(1)) = radius * Math.Sin((schritt) * Math.PI)
                 pfadArray(anzahlSchritte - 1, richtungsArray(2)) = radius * Math.Cos((schritt) * Math.PI)
 
             Else
 
                 For index = 0 To anzahlSchritte - 2
-                    schritt = 1 / grafDigb * index / skalaF
-                    pfadArray(index, richtungsArray(0)) = grafDigb * schritt * richtung
+                    schritt = 1 / halbeSteigung * index / skalaF
+                    pfadArray(index, richtungsArray(0)) = halbeSteigung * schritt * richtung
                     pfadArray(index, richtungsArray(1)) = radius * Math.Sin((schritt) * Math.PI) * -1
                     pfadArray(index, richtungsArray(2)) = radius * Math.Cos((schritt) * Math.PI)
                 Next
 
-                schritt = 1 / grafDigb * breite
-                pfadArray(anzahlSchritte - 1, richtungsArray(0)) = grafDigb * schritt * richtung
+                schritt = 1 / halbeSteigung * breite
+                pfadArray(anzahlSchritte - 1, richtungsArray(0)) = halbeSteigung * schritt * richtung
                 pfadArray(anzahlSchritte - 1, richtungsArray(1)) = radius * Math.Sin((schritt) * Math.PI) * -1
                 pfadArray(anzahlSchritte - 1, richtungsArray(2)) = radius * Math.Cos((schritt) * Math.PI)
 
@@ -863,7 +863,7 @@ Module OffsetSplines
         Dim schritt As Double = 0
         Dim f0 As Double
         Dim f1 As Double
-        Dim grafDigb As Double
+        Dim halbeSteigung As Double
         Dim linkeZahnkanten As Double
         Dim stepx As Double
         Dim index As Integer
@@ -880,8 +880,8 @@ Module OffsetSplines
         f0 = (breite + ZahnBreite) / helPitch
         schritt = 0
         f1 = 2 * f0
-        ' grafDigb again equals helPitch / 2; breite + ZahnBreite = 0 gives NaN.
-        grafDigb = (breite + ZahnBreite) / f1
+        ' halbeSteigung again equals helPitch / 2; breite + ZahnBreite = 0 gives NaN.
+        halbeSteigung = (breite + ZahnBreite) / f1
 
         anzahlSchritte = (breite + ZahnBreite) * skalaF
         anzahlSchritte = Convert.ToInt32(Math.Floor(CType(anzahlSchritte, Decimal)) + 1)
@@ -892,51 +892,51 @@ Module OffsetSplines
 
         If schraeg = True Then
             For index = 0 To index2 - 1
-                schritt = 1 / grafDigb * index / skalaF
-                pfadArray(index, richtungsArray(0)) = grafDigb * schritt * richtung
+                schritt = 1 / halbeSteigung * index / skalaF
+                pfadArray(index, richtungsArray(0)) = halbeSteigung * schritt * richtung
                 pfadArray(index, richtungsArray(1)) = radius * Math.Sin(schritt * Math.PI) * -1
                 pfadArray(index, richtungsArray(2)) = radius * Math.Cos(schritt * Math.PI)
             Next
 
-            schritt = 1 / grafDigb * ZahnBreite
-            pfadArray(index2, richtungsArray(0)) = grafDigb * schritt * richtung
+            schritt = 1 / halbeSteigung * ZahnBreite
+            pfadArray(index2, richtungsArray(0)) = halbeSteigung * schritt * richtung
             pfadArray(index2, richtungsArray(1)) = radius * Math.Sin(schritt * Math.PI) * -1
             pfadArray(index2, richtungsArray(2)) = radius * Math.Cos(schritt * Math.PI)
 
             For index = index2 + 1 To anzahlSchritte - 2
-                schritt = 1 / grafDigb * index / skalaF
-                pfadArray(index, richtungsArray(0)) = grafDigb * schritt * richtung
+                schritt = 1 / halbeSteigung * index / skalaF
+                pfadArray(index, richtungsArray(0)) = halbeSteigung * schritt * richtung
                 pfadArray(index, richtungsArray(1)) = radius * Math.Sin(schritt * Math.PI) * -1
                 pfadArray(index, richtungsArray(2)) = radius * Math.Cos(schritt * Math.PI)
             Next
 
-            schritt = 1 / grafDigb * (ZahnBreite + breite)
-            pfadArray(anzahlSchritte - 1, richtungsArray(0)) = grafDigb * schritt * richtung
+            schritt = 1 / halbeSteigung * (ZahnBreite + breite)
+            pfadArray(anzahlSchritte - 1, richtungsArray(0)) = halbeSteigung * schritt * richtung
             pfadArray(anzahlSchritte - 1, richtungsArray(1)) = radius * Math.Sin(schritt * Math.PI) * -1
             pfadArray(anzahlSchritte - 1, richtungsArray(2)) = radius * Math.Cos(schritt * Math.PI)
 
         Else
             For index = 0 To index2 - 1
-                schritt = 1 / grafDigb * index / skalaF
-                pfadArray(index, richtungsArray(0)) = grafDigb * schritt * richtung
+                schritt = 1 / halbeSteigung * index / skalaF
+                pfadArray(index, richtungsArray(0)) = halbeSteigung * schritt * richtung
                 pfadArray(index, richtungsArray(1)) = radius * Math.Sin(schritt * Math.PI)
                 pfadArray(index, richtungsArray(2)) = radius * Math.Cos(schritt * Math.PI)
             Next
 
-            schritt = 1 / grafDigb * ZahnBreite
-            pfadArray(index2, richtungsArray(0)) = grafDigb * schritt * richtung
+            schritt = 1 / halbeSteigung * ZahnBreite
+            pfadArray(index2, richtungsArray(0)) = halbeSteigung * schritt * richtung
             pfadArray(index2, richtungsArray(1)) = radius * Math.Sin(schritt * Math.PI)
             pfadArray(index2, richtungsArray(2)) = radius * Math.Cos(schritt * Math.PI)
 
             For index = index2 + 1 To anzahlSchritte - 2
-                schritt = 1 / grafDigb * index / skalaF
-                pfadArray(index, richtungsArray(0)) = grafDigb * schritt * richtung
+                schritt = 1 / halbeSteigung * index / skalaF
+                pfadArray(index, richtungsArray(0)) = halbeSteigung * schritt * richtung
                 pfadArray(index, richtungsArray(1)) = radius * Math.Sin(schritt * Math.PI)
                 pfadArray(index, richtungsArray(2)) = radius * Math.Cos(schritt * Math.PI)
             Next
 
-            schritt = 1 / grafDigb * (ZahnBreite + breite)
-            pfadArray(anzahlSchritte - 1, richtungsArray(0)) = grafDigb * schritt * richtung
+            schritt = 1 / halbeSteigung * (ZahnBreite + breite)
+            pfadArray(anzahlSchritte - 1, richtungsArray(0)) = halbeSteigung * schritt * richtung
             pfadArray(anzahlSchritte - 1, richtungsArray(1)) = radius * Math.Sin(schritt * Math.PI)
             pfadArray(anzahlSchritte - 1, richtungsArray(2)) = radius * Math.Cos(schritt * Math.PI)
 
@@ -982,7 +982,7 @@ Module OffsetSplines
             If stepx > breite Then
                 stepx = breite
             End If
-            linkeZahnkanten = Math.Sqrt(CType(breite * breite - stepx * stepx, Double))
+            linkeZahnkanten = Math.Sqrt(breite * breite - stepx * stepx)
             linkeZahnkanten = breite - linkeZahnkanten
 
             If richtungsArray(0) = 0 Then
