@@ -104,11 +104,11 @@ FEHLER:
             If Not Model.GetType = swDocumentTypes_e.swDocDRAWING Then
                 Model = Nothing
                 templatePath = SWApp.GetUserPreferenceStringValue(swUserPreferenceStringValue_e.swDefaultTemplateDrawing)
-                Model = (SWApp.NewDocument(templatePath, 0, 0, 0))
+                Model = (SWApp.NewDocument(templatePath, swDwgPaperSizes_e.swDwgPaperAsize, 0, 0))
             End If
         Else
             templatePath = SWApp.GetUserPreferenceStringValue(swUserPreferenceStringValue_e.swDefaultTemplateDrawing)
-            Model = (SWApp.NewDocument(templatePath, 0, 0, 0))
+            Model = (SWApp.NewDocument(templatePath, swDwgPaperSizes_e.swDwgPaperAsize, 0, 0))
         End If
 
         If Model Is Nothing Then
@@ -146,9 +146,7 @@ FEHLER:
     End Sub
     
     Private Function getprop(ByRef name As String, ByRef drawing As Object) As String
-        Dim ret_val As String
-        ret_val = drawing.CustomInfo2("", name)
-        Return ret_val
+        Return drawing.CustomInfo2("", name)
     End Function
     Private Function newSelectionNotify() As Integer
         ' Records that a selection happened.

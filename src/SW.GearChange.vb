@@ -12,7 +12,7 @@ Partial Module SW
         Dim selmgr As Object = Nothing
         Dim nType As Integer
         Dim selData As SelectData = Nothing
-        Dim featDef As Feature
+        Dim pathFeat As Feature
         Dim modExt As ModelDocExtension = Nothing
         Dim subFeat As Feature = Nothing
         Dim skt As Sketch = Nothing
@@ -20,8 +20,8 @@ Partial Module SW
         Dim dispDim As DisplayDimension = Nothing
         Dim dimen As Dimension = Nothing
         Dim helixData As HelixFeatureData = Nothing
-        Dim refPlane As Callout = Nothing
-        Dim swRefPlane As Object = Nothing
+        Dim swCallout As Callout = Nothing
+        Dim boreDim As Object = Nothing
         Dim int_color(2) As Integer
         Dim count As Integer
         Dim i As Short
@@ -71,7 +71,7 @@ Partial Module SW
             part.ClearSelection2(True)
             subFeat.Select2(True, 1)
             nType = selmgr.GetSelectedObjectType3(1, -1)
-            If nType = 9 Then
+            If nType = SwConst.swSelectType_e.swSelSKETCHES Then
                 part.EditSketch()
                 skt = part.GetActiveSketch2
                 Exit While
@@ -118,7 +118,7 @@ Partial Module SW
                         .ClearSelection2(True)
                         feat.Select2(True, 1)
                         nType = selmgr.GetSelectedObjectType3(1, -1)
-                        If nType = 9 Then
+                        If nType = SwConst.swSelectType_e.swSelSKETCHES Then
                             ' A_da_userDefined is divided by 1000 before it is added. For example,
                             ' d_a 0.1 and 2 give 0.102.
                             dimen.Value = Math.Abs(gear.d_a + gear.A_da_userDefined / 1000) 'm
@@ -132,7 +132,7 @@ Partial Module SW
                         .ClearSelection2(True)
                         feat.Select2(True, 1)
                         nType = selmgr.GetSelectedObjectType3(1, -1)
-                        If nType = 9 Then
+                        If nType = SwConst.swSelectType_e.swSelSKETCHES Then
                             If gear.Innendurchmesser > 0 Then ' Innendurchmesser größer 0 darf gesetzt werden
                                 dimen.Value = gear.Innendurchmesser
                             Else
@@ -171,7 +171,7 @@ Partial Module SW
                             nType = selmgr.GetSelectedObjectType3(1, -1)
                             ' Only features whose selected type is 22 and that carry eA_di are
                             ' deleted.
-                            If nType = 22 Then ' Falls Achse löschen
+                            If nType = SwConst.swSelectType_e.swSelBODYFEATURES Then ' Falls Achse löschen
                                 modExt.DeleteSelection2(3)
                             End If
                         End If
@@ -201,17 +201,17 @@ Partial Module SW
                 End If
                 i = i + 1
             Loop
-            modExt.SelectByID2(namePlane, "PLANE", 0, 0, 0, False, 0, refPlane, 0)
+            modExt.SelectByID2(namePlane, "PLANE", 0, 0, 0, False, 0, swCallout, 0)
             part.SketchManager.InsertSketch(True)
             ' Diameter / 2000 gives the radius in m. For example, 40 gives 0.02.
             part.SketchManager.CreateCircleByRadius(0, 0, 0, gear.Innendurchmesser / 2000) ' m
             part.AddDimension2(0, Math.Abs(gear.Innendurchmesser) / 2000, Math.Abs(gear.Innendurchmesser) / 2000)
 
             selmgr = part.SelectionManager
-            swRefPlane = selmgr.GetSelectedObject6(1, -1).GetDimension
+            boreDim = selmgr.GetSelectedObject6(1, -1).GetDimension
             ' Naming it eA_di lets later runs find and update this bore instead of cutting a new
             ' one.
-            swRefPlane.name = "eA_di"
+            boreDim.name = "eA_di"
 
             part.FeatureManager.FeatureCut(True, False, False, _
             1, 0, 0, 0, _
@@ -226,14 +226,14 @@ Partial Module SW
             Dim sweepdef As SweepFeatureData = cutSweep.GetDefinition
             ' Must stay paired with ReleaseSelectionAccess after the helix is modified.
             sweepdef.AccessSelections(part, Nothing)
-            featDef = sweepdef.Path
-            helixData = featDef.GetDefinition
+            pathFeat = sweepdef.Path
+            helixData = pathFeat.GetDefinition
             helixData.Clockwise = Not gear.schraegungsrichtung
             ' For example, p_x 50 with z = 20 gives a pitch of 1.0.
             helixData.Pitch = gear.p_x * Math.Abs(gear.z) / 1000 '(1000: m->mm)
             ' For example, b = 20 gives a height of 0.0203.
             helixData.Height = gear.b * 0.001015 '(1000: m->mm, 1,015: um 1,5% verlängert)
-            featDef.ModifyDefinition(helixData, part, Nothing)
+            pathFeat.ModifyDefinition(helixData, part, Nothing)
             sweepdef.ReleaseSelectionAccess()
             part.ClearSelection2(True)
         End If
@@ -288,14 +288,14 @@ Partial Module SW
             helixData = Nothing
         End If
 
-        If Not refPlane Is Nothing Then
-            If System.Runtime.InteropServices.Marshal.IsComObject(refPlane) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(refPlane)
-            refPlane = Nothing
+        If Not swCallout Is Nothing Then
+            If System.Runtime.InteropServices.Marshal.IsComObject(swCallout) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(swCallout)
+            swCallout = Nothing
         End If
 
-        If Not swRefPlane Is Nothing Then
-            If System.Runtime.InteropServices.Marshal.IsComObject(swRefPlane) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(swRefPlane)
-            swRefPlane = Nothing
+        If Not boreDim Is Nothing Then
+            If System.Runtime.InteropServices.Marshal.IsComObject(boreDim) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(boreDim)
+            boreDim = Nothing
         End If
 
         If Not skSeg Is Nothing Then

@@ -17,11 +17,11 @@ Partial Module SW
         'Optional hstype As Short: gibt den typ an (wellen ) 1: insert shaft, 2 create new
         Dim partpath As String
         Dim partDoc As Object = Nothing 'Part
-        Dim oldactivDoc As Object = Nothing
+        Dim selectedView As Object = Nothing
         Dim selmgr As SldWorks.SelectionMgr = Nothing
         Dim activDoc As SldWorks.ModelDoc2 = Nothing
-        Dim gespeicher As Boolean
-        Dim getting1 As String
+        Dim partWasVisible As Boolean
+        Dim calcData As String
         Dim anzahl As Integer
         Dim anzahlsel As Integer
         Dim feat As SldWorks.Feature = Nothing
@@ -40,7 +40,7 @@ Partial Module SW
         Dim Selected As String = ""
         Dim typefilter As String
         Dim hsfilter As String
-        Dim mystr As String = ""
+        Dim drawingTitle As String = ""
         Dim result As MsgBoxResult
 
         'Schritt 1 relevante Features aus dem Bauteil auslesen
@@ -50,31 +50,31 @@ Partial Module SW
             SWApp.Visible = True
         End If
         activDoc = SWApp.ActiveDoc
-        getting1 = "---"
+        calcData = "---"
         anzahl = 0
         anzahlsel = 0
         featselect = Nothing
         If Not activDoc Is Nothing Then
             If FromDrawing Then
-                mystr = activDoc.GetTitle
+                drawingTitle = activDoc.GetTitle
                 selmgr = activDoc.SelectionManager
                 Dim typ As String
                 ' Before version 14 the older selection calls are used. From 14 on, the calls
                 ' taking a mark of -1 return the selection regardless of mark.
                 If Val(sldwversion) < 14 Then
-                    oldactivDoc = selmgr.GetSelectedObject3(1)
+                    selectedView = selmgr.GetSelectedObject3(1)
                     typ = selmgr.GetSelectedObjectType2(1)
                 Else
-                    oldactivDoc = selmgr.GetSelectedObject6(1, -1)
+                    selectedView = selmgr.GetSelectedObject6(1, -1)
                     typ = selmgr.GetSelectedObjectType3(1, -1)
                 End If
                 Select Case typ
                     Case SwConst.swSelectType_e.swSelDRAWINGVIEWS
-                        Selected = oldactivDoc.GetReferencedModelName
-                        partpath = oldactivDoc.name
+                        Selected = selectedView.GetReferencedModelName
+                        partpath = selectedView.name
                     Case Else
                         MsgBox(lang.getText("err_noView_selected"), , msgboxHeadline)
-                        getting1 = "BREAK"
+                        calcData = "BREAK"
                         GoTo nix
                 End Select
                 partDoc = SWApp.GetOpenDocumentByName(Selected)
@@ -84,7 +84,7 @@ Partial Module SW
                 End If
                 ' Remembers whether the referenced part was visible before it was activated.
                 ' Afterwards this decides whether the part is closed again or reopened.
-                gespeicher = partDoc.Visible
+                partWasVisible = partDoc.Visible
                 activDoc = SWApp.ActivateDoc2(Selected, True, errorCode)
             End If
             id = 1
@@ -188,19 +188,19 @@ Partial Module SW
                                 If InStr(sourceinfos(id), hsfilter) > 0 Then
                                     ' Style 36 is Yes/No buttons plus the question icon.
                                     If MsgBox(lang.getText("msg_opencalcfrompart"), 36, lang.getText("msg_loadcalc")) = MsgBoxResult.Yes Then
-                                        getting1 = sourceinfos(id)
+                                        calcData = sourceinfos(id)
                                         Exit For
                                     Else
-                                        getting1 = "---"
+                                        calcData = "---"
                                     End If
                                 Else
-                                    getting1 = "---"
+                                    calcData = "---"
                                 End If
                             Else
                                 ' When called from a drawing and no hstype is given, the single
                                 ' match is loaded without asking.
                                 If FromDrawing Then
-                                    getting1 = sourceinfos(id)
+                                    calcData = sourceinfos(id)
                                     Exit For
                                 ElseIf herstelldaten Then
                                     result = MsgBox(lang.getText("msg_loadcalcfrompart"), 36, lang.getText("msg_herstelldaten"))
@@ -208,14 +208,14 @@ Partial Module SW
                                     result = MsgBox(lang.getText("msg_opencalcfrompart"), 36, lang.getText("msg_loadcalc"))
                                 End If
                                 If result = MsgBoxResult.Yes Then
-                                    getting1 = sourceinfos(id)
+                                    calcData = sourceinfos(id)
                                     Exit For
                                 Else
-                                    getting1 = "---"
+                                    calcData = "---"
                                 End If
                             End If
                         Else
-                            getting1 = "---"
+                            calcData = "---"
                         End If
                     Next
                 ElseIf anzahlsel = 1 Then
@@ -233,17 +233,17 @@ Partial Module SW
                                         hsfilter = "typ=""" & hstype & """"
                                         If InStr(sourceinfos(id), hsfilter) > 0 Then
                                             If MsgBox(lang.getText("msg_opencalcfrompart"), 36, lang.getText("msg_loadcalc")) = MsgBoxResult.Yes Then
-                                                getting1 = sourceinfos(id)
+                                                calcData = sourceinfos(id)
                                                 Exit For
                                             Else
-                                                getting1 = "---"
+                                                calcData = "---"
                                             End If
                                         Else
-                                            getting1 = "---"
+                                            calcData = "---"
                                         End If
                                     Else
                                         If FromDrawing Then
-                                            getting1 = sourceinfos(id)
+                                            calcData = sourceinfos(id)
                                             Exit For
                                         ElseIf herstelldaten Then
                                             result = MsgBox(lang.getText("msg_loadcalcfrompart"), 36, lang.getText("msg_herstelldaten"))
@@ -251,20 +251,20 @@ Partial Module SW
                                             result = MsgBox(lang.getText("msg_opencalcfrompart"), 36, lang.getText("msg_loadcalc"))
                                         End If
                                         If result = MsgBoxResult.Yes Then
-                                            getting1 = sourceinfos(id)
+                                            calcData = sourceinfos(id)
                                             Exit For
                                         Else
-                                            getting1 = "---"
+                                            calcData = "---"
                                         End If
                                     End If
                                 Else
-                                    getting1 = "---"
+                                    calcData = "---"
                                 End If
                             Else
-                                getting1 = "---"
+                                calcData = "---"
                             End If
                         Else
-                            getting1 = "---"
+                            calcData = "---"
                         End If
                     Next
                 ElseIf anzahl > 1 Then
@@ -282,12 +282,12 @@ Partial Module SW
                         End Select
                         ' "BREAK" tells the caller to stop rather than start an empty calculation.
                         ' It is also returned when no drawing view is selected.
-                        getting1 = "BREAK"
+                        calcData = "BREAK"
                     Else
-                        getting1 = "---"
+                        calcData = "---"
                     End If
                 Else
-                    getting1 = "---"
+                    calcData = "---"
                 End If
                 ' The scan and the selection checks changed the selection, so it is cleared before
                 ' returning to the user.
@@ -296,8 +296,8 @@ Partial Module SW
             ' Returns to the drawing by its title. A part that was hidden before is closed, and a
             ' visible one is opened again so its window stays available.
             If FromDrawing Then
-                activDoc = SWApp.ActivateDoc2(mystr, True, errorCode)
-                If Not gespeicher Then
+                activDoc = SWApp.ActivateDoc2(drawingTitle, True, errorCode)
+                If Not partWasVisible Then
                     'dokument wieder schließen
                     partDoc.Visible = True
                     SWApp.CloseDoc(Selected)
@@ -308,7 +308,7 @@ Partial Module SW
                 SWApp.DocumentVisible(True, swDocumentTypes_e.swDocPART)
                 ' The drawing is activated again last, so it is the active document when control
                 ' returns to the caller.
-                activDoc = SWApp.ActivateDoc2(mystr, True, errorCode)
+                activDoc = SWApp.ActivateDoc2(drawingTitle, True, errorCode)
             End If
         End If
 nix:
@@ -325,9 +325,9 @@ nix:
             If Marshal.IsComObject(activDoc) Then Marshal.ReleaseComObject(activDoc)
             activDoc = Nothing
         End If
-        If Not oldactivDoc Is Nothing Then
-            If Marshal.IsComObject(oldactivDoc) Then Marshal.ReleaseComObject(oldactivDoc)
-            oldactivDoc = Nothing
+        If Not selectedView Is Nothing Then
+            If Marshal.IsComObject(selectedView) Then Marshal.ReleaseComObject(selectedView)
+            selectedView = Nothing
         End If
         If Not partDoc Is Nothing Then
             If Marshal.IsComObject(partDoc) Then Marshal.ReleaseComObject(partDoc)
@@ -370,6 +370,6 @@ nix:
                 End If
             Next
         End If
-        Return getting1
+        Return calcData
     End Function
 End Module

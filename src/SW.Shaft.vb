@@ -19,7 +19,7 @@ Partial Module SW
         Dim selection_break As Boolean
         Dim i As Short
 
-        Dim aContext As Object = Nothing
+        Dim swSelMgr As Object = Nothing
         Dim swSelected As Object = Nothing
 
         Dim swSk As Sketch = Nothing
@@ -52,7 +52,7 @@ Partial Module SW
         Dim BohrungSegD1() As Double
         Dim BohrungSegD2() As Double
         Dim i_startpoint As SketchPoint = Nothing
-        Dim i_selObj As Integer
+        Dim selType As Integer
         ' Layout shared with BohrungenDaten: (0) segment ids, (1) lengths, (2) diameter_1, (3)
         ' diameter_2, all at the same index per segment.
         Dim shaftData(3) As Object
@@ -101,28 +101,28 @@ Partial Module SW
             If Not swModel.GetType = swDocumentTypes_e.swDocPART Then
                 ' wenn zuvor nicht ein Part aktiv war.
                 defaultTemplate = SWApp.GetUserPreferenceStringValue(swUserPreferenceStringValue_e.swDefaultTemplatePart)
-                swModel = SWApp.NewDocument(defaultTemplate, 0, 0.0, 0.0)
+                swModel = SWApp.NewDocument(defaultTemplate, swDwgPaperSizes_e.swDwgPaperAsize, 0.0, 0.0)
             Else
                 Dim aBodies() As Object
                 aBodies = swModel.GetBodies2(swBodyType_e.swAllBodies, True)
-                aContext = swModel.SelectionManager
+                swSelMgr = swModel.SelectionManager
 
 
                 If Not aBodies Is Nothing Then
                     'abfragen wieviel Objekte selectiert sind
                     If Val(sldwversion) < 14 Then
-                        anzahlteile = aContext.GetSelectedObjectCount
+                        anzahlteile = swSelMgr.GetSelectedObjectCount
                     Else
-                        anzahlteile = aContext.GetSelectedObjectCount2(-1)
+                        anzahlteile = swSelMgr.GetSelectedObjectCount2(-1)
                     End If
                     If anzahlteile = 1 Then
                         If Val(sldwversion) < 14 Then
-                            i_selObj = aContext.GetSelectedObjectType(1)
+                            selType = swSelMgr.GetSelectedObjectType(1)
                         Else
-                            i_selObj = aContext.GetSelectedObjectType3(1, -1)
+                            selType = swSelMgr.GetSelectedObjectType3(1, -1)
                         End If
 
-                        If i_selObj = swSelectType_e.swSelBODYFEATURES And aBodies.Length = 1 Then
+                        If selType = swSelectType_e.swSelBODYFEATURES And aBodies.Length = 1 Then
 
                             'er hats angefangen den Part von hier aus zu zeichnen
                             swAttDef = SWApp.DefineAttribute("GWJeA")
@@ -133,8 +133,8 @@ Partial Module SW
 
                             ' The same selection is taken twice: as a Feature, passed to
                             ' swShaftChange, and as an Entity, which carries the attribute.
-                            swFeature = aContext.GetSelectedObject6(1, -1)
-                            swEnt = aContext.GetSelectedObject5(1)
+                            swFeature = swSelMgr.GetSelectedObject6(1, -1)
+                            swEnt = swSelMgr.GetSelectedObject5(1)
 
                             If Not swEnt Is Nothing Then
                                 i = 0
@@ -167,9 +167,7 @@ Partial Module SW
                                         ' erzeugt vermutlich ein Shaft von hier aus
 
                                         ' Prompt the user for yes/no
-                                        Dim result As Integer = MsgBox(lang.getText("txt_bauteil_anpassen"), MsgBoxStyle.YesNo, msgboxHeadline)
-
-                                        If result = vbYes Then
+                                        If MsgBox(lang.getText("txt_bauteil_anpassen"), MsgBoxStyle.YesNo, msgboxHeadline) = vbYes Then
                                             getpreftoggle()
 
                                             xmlNodeList = xmldoc.GetElementsByTagName("Segment")
@@ -250,37 +248,37 @@ Partial Module SW
                                             setpreftoggle()
                                             ' neues Bauteil öffnen
                                             defaultTemplate = SWApp.GetUserPreferenceStringValue(swUserPreferenceStringValue_e.swDefaultTemplatePart)
-                                            swModel = SWApp.NewDocument(defaultTemplate, 0, 0.0, 0.0)
+                                            swModel = SWApp.NewDocument(defaultTemplate, swDwgPaperSizes_e.swDwgPaperAsize, 0.0, 0.0)
                                         Else
                                             ' Code to execute when respond with "No" selection.
                                             defaultTemplate = SWApp.GetUserPreferenceStringValue(swUserPreferenceStringValue_e.swDefaultTemplatePart)
-                                            swModel = SWApp.NewDocument(defaultTemplate, 0, 0.0, 0.0)
+                                            swModel = SWApp.NewDocument(defaultTemplate, swDwgPaperSizes_e.swDwgPaperAsize, 0.0, 0.0)
                                         End If
                                     Else
                                         'neues Bauteil nicht als Shaft gezeichnet
                                         defaultTemplate = SWApp.GetUserPreferenceStringValue(swUserPreferenceStringValue_e.swDefaultTemplatePart)
-                                        swModel = SWApp.NewDocument(defaultTemplate, 0, 0.0, 0.0)
+                                        swModel = SWApp.NewDocument(defaultTemplate, swDwgPaperSizes_e.swDwgPaperAsize, 0.0, 0.0)
                                     End If
                                 Else
                                     'neues Bauteil Attribut konnte nicht gefunden werden aber das Feature gehört zu einem Shaft
                                     defaultTemplate = SWApp.GetUserPreferenceStringValue(swUserPreferenceStringValue_e.swDefaultTemplatePart)
-                                    swModel = SWApp.NewDocument(defaultTemplate, 0, 0.0, 0.0)
+                                    swModel = SWApp.NewDocument(defaultTemplate, swDwgPaperSizes_e.swDwgPaperAsize, 0.0, 0.0)
                                 End If
                             Else
                                 ' das Bauteil gehört nicht zu einem Shaft da Entity nicht bekannt.
                                 defaultTemplate = SWApp.GetUserPreferenceStringValue(swUserPreferenceStringValue_e.swDefaultTemplatePart)
-                                swModel = SWApp.NewDocument(defaultTemplate, 0, 0.0, 0.0)
+                                swModel = SWApp.NewDocument(defaultTemplate, swDwgPaperSizes_e.swDwgPaperAsize, 0.0, 0.0)
                             End If
                         Else
                             ' neues Bauteil öffnen
                             defaultTemplate = SWApp.GetUserPreferenceStringValue(swUserPreferenceStringValue_e.swDefaultTemplatePart)
-                            swModel = SWApp.NewDocument(defaultTemplate, 0, 0.0, 0.0)
+                            swModel = SWApp.NewDocument(defaultTemplate, swDwgPaperSizes_e.swDwgPaperAsize, 0.0, 0.0)
 
                         End If
                     Else
                         ' neues Bauteil öffnen
                         defaultTemplate = SWApp.GetUserPreferenceStringValue(swUserPreferenceStringValue_e.swDefaultTemplatePart)
-                        swModel = SWApp.NewDocument(defaultTemplate, 0, 0.0, 0.0)
+                        swModel = SWApp.NewDocument(defaultTemplate, swDwgPaperSizes_e.swDwgPaperAsize, 0.0, 0.0)
 
                     End If
                 End If
@@ -288,7 +286,7 @@ Partial Module SW
         Else
             ' neues Bauteil öffnen
             defaultTemplate = SWApp.GetUserPreferenceStringValue(swUserPreferenceStringValue_e.swDefaultTemplatePart)
-            swModel = SWApp.NewDocument(defaultTemplate, 0, 0.0, 0.0)
+            swModel = SWApp.NewDocument(defaultTemplate, swDwgPaperSizes_e.swDwgPaperAsize, 0.0, 0.0)
         End If
 
         ' Errors from here on jump to wrapup, so preferences are restored and COM references
@@ -412,8 +410,8 @@ Partial Module SW
 
 
         ' Define selection data to select start point as ref geom for line
-        aContext = swModel.SelectionManager
-        aselection = aContext.CreateSelectData
+        swSelMgr = swModel.SelectionManager
+        aselection = swSelMgr.CreateSelectData
 
         'Draw the lines
         xml_data = New System.Xml.XmlDocument
@@ -458,11 +456,11 @@ Partial Module SW
 
         ' The first selected object after the revolve is taken as the feature that carries the
         ' stored data.
-        aContext = swModel.SelectionManager
+        swSelMgr = swModel.SelectionManager
         If Val(sldwversion) < 14 Then
-            swSelected = aContext.GetSelectedObject3(1)
+            swSelected = swSelMgr.GetSelectedObject3(1)
         Else
-            swSelected = aContext.GetSelectedObject6(1, -1)
+            swSelected = swSelMgr.GetSelectedObject6(1, -1)
         End If
 
         ' Clears the selection so makeBohrung starts with nothing selected.
@@ -523,9 +521,9 @@ cleanup:
         End If
 
 
-        If Not aContext Is Nothing Then
-            If Marshal.IsComObject(aContext) Then Marshal.ReleaseComObject(aContext)
-            aContext = Nothing
+        If Not swSelMgr Is Nothing Then
+            If Marshal.IsComObject(swSelMgr) Then Marshal.ReleaseComObject(swSelMgr)
+            swSelMgr = Nothing
         End If
 
         If Not swSelected Is Nothing Then

@@ -45,8 +45,8 @@ Partial Module SW
         Dim swSelMgr As SldWorks.SelectionMgr = Nothing
         Dim swTextFormat As SldWorks.TextFormat = Nothing
 
-        Dim dummy As Boolean
-        Dim st_xform As String
+        Dim noteSelected As Boolean
+        Dim sheetName As String
         Dim objtype As Integer
         Dim selection As Integer
 
@@ -73,16 +73,16 @@ Partial Module SW
         drawing.ClearSelection2(True)
 
         ' Notes are selected by "name@sheetname", so only notes on the active sheet are found.
-        st_xform = drawing.GetCurrentSheet.GetName
+        sheetName = drawing.GetCurrentSheet.GetName
 
         If Val(sldwversion) < 13 Then
 
-            dummy = swModelDocExt.SelectByID(notename & "@" & st_xform, "NOTE", 0, 0, 0, False, selection, Callout)
+            noteSelected = swModelDocExt.SelectByID(notename & "@" & sheetName, "NOTE", 0, 0, 0, False, selection, Callout)
         Else
-            dummy = swModelDocExt.SelectByID2(notename & "@" & st_xform, "NOTE", 0, 0, 0, False, selection, Callout, 0)
+            noteSelected = swModelDocExt.SelectByID2(notename & "@" & sheetName, "NOTE", 0, 0, 0, False, selection, Callout, 0)
         End If
 
-        If dummy Then
+        If noteSelected Then
             swSelMgr = drawing.SelectionManager
             If Val(sldwversion) < 14 Then
 
@@ -115,7 +115,7 @@ Partial Module SW
 
                 End If
 
-                If objtype = 15 Then
+                If objtype = SwConst.swSelectType_e.swSelNOTES Then
 
                     ' An exact name match is required before the existing note is reused. Any
                     ' other selected object falls through to inserting a new note.
@@ -350,8 +350,8 @@ aufraeumen:
     Public Sub savedatatoCAD(ByRef SWPart As SldWorks.ModelDoc2, ByRef swFeat As Object, ByRef objXML As System.Xml.XmlDocument)
 
         Dim swAttr As Object = Nothing
-        Dim attname, attvalue As String
-        Dim watchcount As Short
+        Dim attname As String
+        Dim attNumber As Short
         Dim flag As Boolean
         Dim theFeat As Object = Nothing
 
@@ -362,11 +362,11 @@ aufraeumen:
 
         ' Probes names until one cannot be selected. For example, with GALBEDOR_eAssistant1 and
         ' GALBEDOR_eAssistant2 present, attname ends as GALBEDOR_eAssistant3.
-        watchcount = 0
+        attNumber = 0
         Do
-            watchcount = watchcount + 1
+            attNumber = attNumber + 1
 
-            attname = "GALBEDOR_eAssistant" & watchcount
+            attname = "GALBEDOR_eAssistant" & attNumber
 
             If Val(sldwversion) < 13 Then
 
@@ -377,9 +377,7 @@ aufraeumen:
 
         Loop While flag
 
-        attvalue = "GWJeA"
-
-        swAttr = SWApp.DefineAttribute(attvalue)
+        swAttr = SWApp.DefineAttribute("GWJeA")
         flag = swAttr.AddParameter("GALBEDOR_eACalculation_Data", SwConst.swParamType_e.swParamTypeString, 0.0, 0)
         flag = swAttr.register
 
