@@ -20,7 +20,7 @@ Partial Module SW
         Dim boolStatus As Boolean
         Dim swLine As SldWorks.SketchLine = Nothing
         Dim swFeatMgr As SldWorks.FeatureManager = Nothing
-        Dim errors As Integer
+        Dim mark As Integer
         Dim swSketches(4) As SldWorks.Sketch
         Dim punkt As Point3D = Nothing
         Dim i As Short
@@ -80,7 +80,7 @@ Partial Module SW
             If Not (swModel Is Nothing) Then
                 ' Type 1 is a part document. An active part that already has bodies is left alone
                 ' and a new part is created, while an empty part is reused.
-                If swModel.GetType = 1 Then
+                If swModel.GetType = SwConst.swDocumentTypes_e.swDocPART Then
 
                     swSelMgr = swModel.SelectionManager
                     swBodies = swModel.GetBodies2(SwConst.swBodyType_e.swAllBodies, True)
@@ -177,7 +177,7 @@ Partial Module SW
             ' error path.
             swSketchMgr.AddToDB = True
 
-            swDocE.SelectByID2(sName, "PLANE", 0, 0, 0, False, errors, swCallout, 0)
+            swDocE.SelectByID2(sName, "PLANE", 0, 0, 0, False, mark, swCallout, 0)
             swSketchMgr.InsertSketch(True)
 
             ' Linie von Mitte nach außen
@@ -338,16 +338,16 @@ Partial Module SW
             If bevelgear.bohrungsdurchmesser > 0 Then
                 ' The bore is sketched on the second reference plane, centred on the axis. For
                 ' example, a 20 mm bore gives a 0.01 m radius.
-                swDocE.SelectByID2(sName1, "PLANE", 0, 0, 0, False, errors, swCallout, 0)
+                swDocE.SelectByID2(sName1, "PLANE", 0, 0, 0, False, mark, swCallout, 0)
                 swModel.SketchManager.InsertSketch(True)
                 swModel.SketchManager.CreateCircleByRadius(0, 0, 0, bevelgear.bohrungsdurchmesser / 2000)
-                swFeatMgr.FeatureCut3(True, False, True, 1, 0, 0, 0, False, False, False, False, 0, 0, False, False, False, False, False, True, True, False, False, False, 0, 0, False)
+                swFeatMgr.FeatureCut3(True, False, True, SwConst.swEndConditions_e.swEndCondThroughAll, SwConst.swEndConditions_e.swEndCondBlind, 0, 0, False, False, False, False, 0, 0, False, False, False, False, False, True, True, False, False, False, SwConst.swStartConditions_e.swStartSketchPlane, 0, False)
             End If
             swModel.ClearSelection2(True)
             Call setbacktgltempaxis(swModel)
             swModel.ClearSelection2(True)
 
-            swModel.ShowNamedView2("*Isometrisch", 7)
+            swModel.ShowNamedView2("*Isometrisch", SwConst.swStandardViews_e.swIsometricView)
             swModel.ViewZoomtofit2()
             swModel.SketchManager.AddToDB = False
             Call savedatatoCAD(swModel, swSelObj, bevelgear.XML_Data)

@@ -8,7 +8,7 @@ Partial Module SW
     Public Function profilerzeugenBevelgear(ByRef i As Integer, ByRef part As SldWorks.ModelDoc2) As SldWorks.Sketch
         Dim callout As SldWorks.Callout
         Dim ebenenName As String
-        Dim tSTValele As Integer
+        Dim pointCount As Integer
         Dim Mark As Integer
         Dim modelDocExtension As SldWorks.ModelDocExtension
         Dim punkte As Point3D
@@ -23,7 +23,7 @@ Partial Module SW
 
         modelDocExtension = Nothing
         callout = Nothing
-        tSTValele = 0
+        pointCount = 0
         ebenenName = ""
 
         Dim selData As SldWorks.SelectData
@@ -37,10 +37,10 @@ Partial Module SW
         ' Kopfkreislinie erzeugen
 
         multiSegSplinePunkteArray = Allgemeines.bevelgear.kopfabrundungLeftPunkteArray(i)
-        tSTValele = multiSegSplinePunkteArray.Length
+        pointCount = multiSegSplinePunkteArray.Length
         ' Each point takes three slots (x, y, z). For example, 5 points give indices 0 to 14.
-        ReDim multiSegSplinePunkte3D(tSTValele * 3 - 1)
-        For punktNr = 0 To tSTValele - 1
+        ReDim multiSegSplinePunkte3D(pointCount * 3 - 1)
+        For punktNr = 0 To pointCount - 1
             punkte = multiSegSplinePunkteArray(punktNr)
             ' The API works in metres, so each value is divided by 1000. For example, 25 becomes
             ' 0.025.
@@ -56,9 +56,9 @@ Partial Module SW
         ' the loop below skips it. The other point lists are read without a check and must not be
         ' Nothing.
         If Not (multiSegSplinePunkteArray Is Nothing) Then
-            tSTValele = multiSegSplinePunkteArray.Length
-            ReDim multiSegSplinePunkte3D(tSTValele * 3 - 1)
-            For punktNr = 0 To tSTValele - 1
+            pointCount = multiSegSplinePunkteArray.Length
+            ReDim multiSegSplinePunkte3D(pointCount * 3 - 1)
+            For punktNr = 0 To pointCount - 1
                 punkte = multiSegSplinePunkteArray(punktNr)
                 multiSegSplinePunkte3D(punktNr * 3) = punkte.x / 1000
                 multiSegSplinePunkte3D(punktNr * 3 + 1) = punkte.y / 1000
@@ -69,9 +69,9 @@ Partial Module SW
 
         'Hauptschneide erzeugen
         multiSegSplinePunkteArray = Allgemeines.bevelgear.hauptschneideLeftPunkteArray(i)
-        tSTValele = multiSegSplinePunkteArray.Length
-        ReDim multiSegSplinePunkte3D(tSTValele * 3 - 1)
-        For punktNr = 0 To tSTValele - 1
+        pointCount = multiSegSplinePunkteArray.Length
+        ReDim multiSegSplinePunkte3D(pointCount * 3 - 1)
+        For punktNr = 0 To pointCount - 1
             punkte = multiSegSplinePunkteArray(punktNr)
             multiSegSplinePunkte3D(punktNr * 3) = punkte.x / 1000
             multiSegSplinePunkte3D(punktNr * 3 + 1) = punkte.y / 1000
@@ -81,9 +81,9 @@ Partial Module SW
 
         ' Tippbatch kurve erzeugen
         multiSegSplinePunkteArray = Allgemeines.bevelgear.tipPatchPunkteArray(i)
-        tSTValele = multiSegSplinePunkteArray.Length
-        ReDim multiSegSplinePunkte3D(tSTValele * 3 - 1)
-        For punktNr = 0 To tSTValele - 1
+        pointCount = multiSegSplinePunkteArray.Length
+        ReDim multiSegSplinePunkte3D(pointCount * 3 - 1)
+        For punktNr = 0 To pointCount - 1
             punkte = multiSegSplinePunkteArray(punktNr)
             multiSegSplinePunkte3D(punktNr * 3) = punkte.x / 1000
             multiSegSplinePunkte3D(punktNr * 3 + 1) = punkte.y / 1000
@@ -93,9 +93,9 @@ Partial Module SW
 
         ' Hauptschneide rechts erzeugen
         multiSegSplinePunkteArray = Allgemeines.bevelgear.hauptschneideRightPunkteArray(i)
-        tSTValele = multiSegSplinePunkteArray.Length
-        ReDim multiSegSplinePunkte3D(tSTValele * 3 - 1)
-        For punktNr = 0 To tSTValele - 1
+        pointCount = multiSegSplinePunkteArray.Length
+        ReDim multiSegSplinePunkte3D(pointCount * 3 - 1)
+        For punktNr = 0 To pointCount - 1
             punkte = multiSegSplinePunkteArray(punktNr)
             multiSegSplinePunkte3D(punktNr * 3) = punkte.x / 1000
             multiSegSplinePunkte3D(punktNr * 3 + 1) = punkte.y / 1000
@@ -106,9 +106,9 @@ Partial Module SW
         ' Protuberanzgerade erstellen wenn sie existiert
         multiSegSplinePunkteArray = Allgemeines.bevelgear.protuberanzgeradeRightPunkteArray(i)
         If Not (multiSegSplinePunkteArray Is Nothing) Then
-            tSTValele = multiSegSplinePunkteArray.Length
-            ReDim multiSegSplinePunkte3D(tSTValele * 3 - 1)
-            For punktNr = 0 To tSTValele - 1
+            pointCount = multiSegSplinePunkteArray.Length
+            ReDim multiSegSplinePunkte3D(pointCount * 3 - 1)
+            For punktNr = 0 To pointCount - 1
                 punkte = multiSegSplinePunkteArray(punktNr)
                 multiSegSplinePunkte3D(punktNr * 3) = punkte.x / 1000
                 multiSegSplinePunkte3D(punktNr * 3 + 1) = punkte.y / 1000
@@ -119,9 +119,9 @@ Partial Module SW
 
         'Kopfkreis
         multiSegSplinePunkteArray = Allgemeines.bevelgear.kopfabrundungRightPunkteArray(i)
-        tSTValele = multiSegSplinePunkteArray.Length
-        ReDim multiSegSplinePunkte3D(tSTValele * 3 - 1)
-        For punktNr = 0 To tSTValele - 1
+        pointCount = multiSegSplinePunkteArray.Length
+        ReDim multiSegSplinePunkte3D(pointCount * 3 - 1)
+        For punktNr = 0 To pointCount - 1
             punkte = multiSegSplinePunkteArray(punktNr)
             multiSegSplinePunkte3D(punktNr * 3) = punkte.x / 1000
             multiSegSplinePunkte3D(punktNr * 3 + 1) = punkte.y / 1000
@@ -132,9 +132,9 @@ Partial Module SW
         ' erstellung des patches
         multiSegSplinePunkteArray = Allgemeines.bevelgear.patchPunkteArray(i)
 
-        tSTValele = multiSegSplinePunkteArray.Length
-        ReDim multiSegSplinePunkte3D(tSTValele * 3 - 1)
-        For punktNr = 0 To tSTValele - 1
+        pointCount = multiSegSplinePunkteArray.Length
+        ReDim multiSegSplinePunkte3D(pointCount * 3 - 1)
+        For punktNr = 0 To pointCount - 1
             punkte = multiSegSplinePunkteArray(punktNr)
             multiSegSplinePunkte3D(punktNr * 3) = punkte.x / 1000
             multiSegSplinePunkte3D(punktNr * 3 + 1) = punkte.y / 1000

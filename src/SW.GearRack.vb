@@ -13,11 +13,11 @@ Partial Module SW
         Dim mySketchMgr As SldWorks.SketchManager = Nothing
         Dim myModExt As SldWorks.ModelDocExtension = Nothing
         Dim myBoolstatus As Boolean
-        Dim myfeature As Object = Nothing
+        Dim mySelMgr As Object = Nothing
         Dim bodies() As Object = Nothing
         Dim refPlane(2) As SldWorks.RefPlane
         Dim selDat As SldWorks.SelectData = Nothing
-        Dim refVismode As Integer
+        Dim mark As Integer
         Dim myCallout As SldWorks.Callout = Nothing
         Dim myRefplane As Object = Nothing
         Dim stegsketch As Object = Nothing
@@ -27,8 +27,8 @@ Partial Module SW
         Dim bodyset(1) As Object
         Dim axis As Object = Nothing
         Dim inithelicalsketch As Object = Nothing
-        Dim profileData(2) As Integer
-        Dim profileValue As Double
+        Dim axisOrder(2) As Integer
+        Dim partfaktor As Double
         Dim ix As Integer, iCntr As Integer
 
         If Not SWApp Is Nothing Then
@@ -47,7 +47,7 @@ Partial Module SW
             Else
                 iCntr = (Math.Abs(gear.z) + 1)
             End If
-            Dim anzzahn As Double = 0
+            Dim offX As Double = 0
             ' Lengths are converted from mm to m, which is the unit the SOLIDWORKS API works in.
             Dim laengezahn As Double = (Math.Abs(gear.a) + gear.a_GearRack) / 1000
 
@@ -59,7 +59,7 @@ Partial Module SW
                 ' A new part is created unless the active document is a part that has no bodies
                 ' yet. In that case the empty part is reused.
                 If myModel.GetType = swDocumentTypes_e.swDocPART Then
-                    myfeature = myModel.SelectionManager()
+                    mySelMgr = myModel.SelectionManager()
                     bodies = CObj(myModel).GetBodies2(swBodyType_e.swAllBodies, True)
                     If Not (bodies Is Nothing) Then
                         voreinstellungen = SWApp.GetUserPreferenceStringValue(swUserPreferenceStringValue_e.swDefaultTemplatePart)
@@ -137,26 +137,26 @@ Partial Module SW
                 i += 1
             End While
 
-            myfeature = myModel.SelectionManager
-            selDat = myfeature.CreateSelectData
+            mySelMgr = myModel.SelectionManager
+            selDat = mySelMgr.CreateSelectData
             ' Sketch entities are written straight into the sketch without snapping or inference.
             ' This must be reset to False on both the normal path and the error path.
             mySketchMgr.AddToDB = True
 
             If gear.radiusOrHoehe Then
 
-                myBoolstatus = myModExt.SelectByID2(name3, "PLANE", 0, 0, 0, False, refVismode, myCallout, 0)
+                myBoolstatus = myModExt.SelectByID2(name3, "PLANE", 0, 0, 0, False, mark, myCallout, 0)
                 mySketchMgr.InsertSketch(True)
                 ' The radius is half the diameter, converted to m. For example, 40 mm gives 0.02.
                 mySketchMgr.CreateCircleByRadius(0, 0, 0, (gear.d_a_Zahnstange / 2000))
 
                 myModel.FeatureManager.FeatureExtrusion2(True, False, False, swEndConditions_e.swEndCondBlind, swEndConditions_e.swEndCondBlind, (gear.laengeZahnstange / 1000), 0, False, _
                                     False, False, False, 0, 0, False, _
-                                    False, False, False, True, False, True, swEndConditions_e.swEndCondBlind, 0, False)
+                                    False, False, False, True, False, True, swStartConditions_e.swStartSketchPlane, 0, False)
 
             Else
 
-                myBoolstatus = myModExt.SelectByID2(name, "PLANE", 0, 0, 0, False, refVismode, myCallout, 0)
+                myBoolstatus = myModExt.SelectByID2(name, "PLANE", 0, 0, 0, False, mark, myCallout, 0)
                 mySketchMgr.InsertSketch(True)
                 mySketchMgr.CreateLine(0, 0, 0, 0, (gear.d_a_Zahnstange / 1000), 0)
                 mySketchMgr.CreateLine(0, (gear.d_a_Zahnstange / 1000), 0, (gear.laengeZahnstange / 1000), (gear.d_a_Zahnstange / 1000), 0)
@@ -165,14 +165,14 @@ Partial Module SW
 
                 myModel.FeatureManager.FeatureExtrusion2(True, False, True, swEndConditions_e.swEndCondBlind, swEndConditions_e.swEndCondBlind, (gear.b / 1000), 0, False, _
                                     False, False, False, 0, 0, False, _
-                                    False, False, False, True, False, True, swEndConditions_e.swEndCondBlind, 0, False)
+                                    False, False, False, True, False, True, swStartConditions_e.swStartSketchPlane, 0, False)
 
             End If 'end of radiusOrHoehe
-            myfeature = myModel.SelectionManager
+            mySelMgr = myModel.SelectionManager
             myModel.ClearSelection2(True)
 
 
-            myBoolstatus = myModExt.SelectByID2(name, "PLANE", 0, 0, 0, False, refVismode, myCallout, 0)
+            myBoolstatus = myModExt.SelectByID2(name, "PLANE", 0, 0, 0, False, mark, myCallout, 0)
             
 
             mySketchMgr.InsertSketch(True)
@@ -183,9 +183,9 @@ Partial Module SW
                 laengezahn -= (gear.d_a_Zahnstange / 2000)
             End If
 
-            Dim normally As Boolean = False
+            Dim orient As Boolean = False
 
-            profilerzeugen(myModel, profileData, profileValue, normally, anzzahn, laengezahn)
+            profilerzeugen(myModel, axisOrder, partfaktor, orient, offX, laengezahn)
 
             ' The tooth profile sketch is kept here because the helical branch closes it and later
             ' selects it again as the sweep profile.
@@ -207,17 +207,17 @@ Partial Module SW
                                      False, False, False, 0, 0, False, _
                                      False, False, False, False, False, True, False, True, True, swStartConditions_e.swStartSketchPlane, 0, False)
                 End If
-                myfeature = myModel.SelectionManager
+                mySelMgr = myModel.SelectionManager
                 ' The cut feature just created is taken from the first selection slot. It is the
                 ' seed that is patterned and that the gear data is saved against.
-                bodyset(0) = myfeature.GetSelectedObject6(1, -1)
+                bodyset(0) = mySelMgr.GetSelectedObject6(1, -1)
                 myModel.ClearSelection2(True)
             Else
 
                 'mycutseries berechnen und vormerken
 
                 mySketchMgr.InsertSketch(True)
-                myBoolstatus = myModExt.SelectByID2(name2, "PLANE", 0, 0, 0, False, refVismode, myCallout, 0)
+                myBoolstatus = myModExt.SelectByID2(name2, "PLANE", 0, 0, 0, False, mark, myCallout, 0)
                 Dim l0 As Double
 
                 If gear.radiusOrHoehe Then
@@ -231,7 +231,7 @@ Partial Module SW
                 End If
                 myRefplane = myModel.FeatureManager.InsertRefPlane(swRefPlaneReferenceConstraint_e.swRefPlaneReferenceConstraint_Distance, l0, 0, 0, 0, 0)
 
-                myBoolstatus = myModExt.SelectByID2(myRefplane.name, "PLANE", 0, 0, 0, False, refVismode, myCallout, 0)
+                myBoolstatus = myModExt.SelectByID2(myRefplane.name, "PLANE", 0, 0, 0, False, mark, myCallout, 0)
                 mySketchMgr.InsertSketch(True)
 
 
@@ -271,17 +271,17 @@ Partial Module SW
 
                 myBoolstatus = myModExt.SelectByID2(stegsketch.name, "SKETCH", 0, 0, 0, True, 2, myCallout, 0)
 
-                myfeature = myModel.SelectionManager
+                mySelMgr = myModel.SelectionManager
                 If gear.radiusOrHoehe And Val(sldwversion) >= 25 Then
                     CObj(myModel.FeatureManager).InsertCutSwept5(0, 1, swTwistControlType_e.swTwistControlKeepNormalConstant, False, False, swTangencyType_e.swTangencyNone, swTangencyType_e.swTangencyNone, False, 0, 0, 0, 0, False, True, 0, True, False, False, False, False, 0, 1)
                 Else
                     myModel.FeatureManager.InsertCutSwept3(False, True, 1, False, False, 0, 0, False, 0, 0, 0, 0, False, True, 0, True)
                 End If
-                bodyset(0) = myfeature.GetSelectedObject6(1, -1)
+                bodyset(0) = mySelMgr.GetSelectedObject6(1, -1)
                 myModel.ClearSelection2(True)
 
                 If gear.radiusOrHoehe And Val(sldwversion) < 25 Then
-                    myBoolstatus = myModExt.SelectByID2(myRefplane.name, "PLANE", 0, 0, 0, False, refVismode, myCallout, 0)
+                    myBoolstatus = myModExt.SelectByID2(myRefplane.name, "PLANE", 0, 0, 0, False, mark, myCallout, 0)
                     mySketchMgr.InsertSketch(True)
                     myModel.SketchManager.CreateLine(-l1, -(m1), 0, 0, 0, 0)
                     stegsketch = myModel.GetActiveSketch2
@@ -291,13 +291,13 @@ Partial Module SW
 
                     myBoolstatus = myModExt.SelectByID2(stegsketch.name, "SKETCH", 0, 0, 0, True, 2, myCallout, 0)
 
-                    myfeature = myModel.SelectionManager
+                    mySelMgr = myModel.SelectionManager
                     myModel.FeatureManager.InsertCutSwept3(False, True, 1, False, False, 0, 0, False, 0, 0, 0, 0, False, True, 0, True)
-                    bodyset(1) = myfeature.GetSelectedObject6(1, -1)
+                    bodyset(1) = mySelMgr.GetSelectedObject6(1, -1)
                     myModel.ClearSelection2(True)
                 End If
 
-                myBoolstatus = myModExt.SelectByID2(myRefplane.name, "PLANE", 0, 0, 0, False, refVismode, myCallout, 0)
+                myBoolstatus = myModExt.SelectByID2(myRefplane.name, "PLANE", 0, 0, 0, False, mark, myCallout, 0)
                 ' This hides the selected helper plane so it does not show in the finished part.
                 myModel.BlankRefGeom()
 
@@ -325,7 +325,7 @@ Partial Module SW
 
             setbacktgltempaxis(myModel)
             myModel.ClearSelection2(True)
-            myModel.ShowNamedView2("*Isometrisch", 7)
+            myModel.ShowNamedView2("*Isometrisch", swStandardViews_e.swIsometricView)
             myModel.ViewZoomtofit2()
 
             myModel.SketchManager.AddToDB = False
@@ -351,9 +351,9 @@ Partial Module SW
             If Runtime.InteropServices.Marshal.IsComObject(myModel) Then Runtime.InteropServices.Marshal.ReleaseComObject(myModel)
             myModel = Nothing
         End If
-        If Not myfeature Is Nothing Then
-            If Runtime.InteropServices.Marshal.IsComObject(myfeature) Then Runtime.InteropServices.Marshal.ReleaseComObject(myfeature)
-            myfeature = Nothing
+        If Not mySelMgr Is Nothing Then
+            If Runtime.InteropServices.Marshal.IsComObject(mySelMgr) Then Runtime.InteropServices.Marshal.ReleaseComObject(mySelMgr)
+            mySelMgr = Nothing
         End If
         If Not mySketchMgr Is Nothing Then
             If Runtime.InteropServices.Marshal.IsComObject(mySketchMgr) Then Runtime.InteropServices.Marshal.ReleaseComObject(mySketchMgr)

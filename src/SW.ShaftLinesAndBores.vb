@@ -17,14 +17,13 @@ Partial Module SW
         Dim error_ As Boolean
         Dim myAttributeDef As Object
         Dim Argument_Att As String
-        Dim name As String
         Dim i As Short
         Dim attRef As Object = Nothing
         myAttributeDef = Nothing
         Dim swParameter As Object = Nothing
 
         Dim swSelMgr As SldWorks.SelectionMgr
-        Dim vTmpArray As Object = Nothing
+        Dim selObj As Object = Nothing
         Dim attVal As Object = Nothing
 
         swSelMgr = Nothing
@@ -46,10 +45,9 @@ Partial Module SW
             End If
         Loop Until error_ = False
 
-        name = "GALBEDOR_LinienXML"
         ' The definition holds one string parameter, GALBEDOR_Linien, which receives the whole XML
         ' text.
-        myAttributeDef = SWApp.DefineAttribute(name)
+        myAttributeDef = SWApp.DefineAttribute("GALBEDOR_LinienXML")
         error_ = myAttributeDef.AddParameter("GALBEDOR_Linien", SwConst.swParamType_e.swParamTypeString, 0.0, 0)
 
         error_ = myAttributeDef.register
@@ -74,29 +72,29 @@ Partial Module SW
         ' Versions below 14 use GetSelectedObject3; later versions use GetSelectedObject6 with
         ' mark -1.
         If Val(sldwversion) < 14 Then
-            vTmpArray = swSelMgr.GetSelectedObject3(1)
+            selObj = swSelMgr.GetSelectedObject3(1)
         Else
-            vTmpArray = swSelMgr.GetSelectedObject6(1, -1)
+            selObj = swSelMgr.GetSelectedObject6(1, -1)
         End If
-        If Not vTmpArray Is Nothing Then attVal = vTmpArray.GetSpecificFeature
+        If Not selObj Is Nothing Then attVal = selObj.GetSpecificFeature
         If error_ = True Then
             swSelMgr = SWPart.SelectionManager
             If Val(sldwversion) < 14 Then
-                vTmpArray = swSelMgr.GetSelectedObject3(1)
+                selObj = swSelMgr.GetSelectedObject3(1)
             Else
-                vTmpArray = swSelMgr.GetSelectedObject6(1, -1)
+                selObj = swSelMgr.GetSelectedObject6(1, -1)
             End If
 
-            attVal = vTmpArray.GetSpecificFeature
+            attVal = selObj.GetSpecificFeature
             swParameter = attVal.GetParameter("GALBEDOR_Linien")
             ' Store the complete serialized document as the parameter's string value.
             swParameter.SetStringValue(objXML.OuterXml)
         End If
 
         ' Release each COM reference taken here, and only when it was obtained.
-        If Not (vTmpArray Is Nothing) Then
-            If Marshal.IsComObject(vTmpArray) Then Marshal.ReleaseComObject(vTmpArray)
-            vTmpArray = Nothing
+        If Not (selObj Is Nothing) Then
+            If Marshal.IsComObject(selObj) Then Marshal.ReleaseComObject(selObj)
+            selObj = Nothing
         End If
         If Not (attVal Is Nothing) Then
             If Marshal.IsComObject(attVal) Then Marshal.ReleaseComObject(attVal)
@@ -116,7 +114,7 @@ Partial Module SW
 
         Dim myCallout As SldWorks.Callout
         Dim HasHollowSegments As Boolean
-        Dim error_ As Integer
+        Dim mark As Integer
         Dim swModelDocExt As SldWorks.ModelDocExtension = Nothing
         myCallout = Nothing
         Dim sketchline As SldWorks.SketchLine
@@ -145,9 +143,9 @@ Partial Module SW
         If HasHollowSegments Then
             If Val(sldwversion) < 13 Then
                 ' Select the named plane first so the new sketch opens on it.
-                swModelDocExt.SelectByID(Ebene1, "PLANE", 0, 0, 0, False, error_, myCallout)
+                swModelDocExt.SelectByID(Ebene1, "PLANE", 0, 0, 0, False, mark, myCallout)
             Else
-                swModelDocExt.SelectByID2(Ebene1, "PLANE", 0, 0, 0, False, error_, myCallout, 0)
+                swModelDocExt.SelectByID2(Ebene1, "PLANE", 0, 0, 0, False, mark, myCallout, 0)
             End If
             If Val(sldwversion) < 16 Then
                 part.InsertSketch2(True)

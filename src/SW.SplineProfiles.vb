@@ -142,7 +142,7 @@ Partial Module SW
             If nr = 1 Then
                 part.SketchManager.CreateCircleByRadius(0, 0, 0, teil.dOuter / 2000)
             End If
-            part.FeatureManager.FeatureExtrusion2(True, False, True, 0, 0, profil.b / 1000, 0, False, False, False, False, 0, 0, False, False, False, False, True, False, True, 0, 0, False)
+            part.FeatureManager.FeatureExtrusion2(True, False, True, swEndConditions_e.swEndCondBlind, swEndConditions_e.swEndCondBlind, profil.b / 1000, 0, False, False, False, False, 0, 0, False, False, False, False, True, False, True, swStartConditions_e.swStartSketchPlane, 0, False)
             part.ClearSelection2(True)
 
             'Lücke
@@ -163,7 +163,7 @@ Partial Module SW
                 .CreateArc(0, 0, 0, p1(0) / 1000, p1(1) / 1000, 0, -p1(0) / 1000, p1(1) / 1000, 0, 1)
             End With
             part.SketchManager.InsertSketch(True)
-            part.FeatureManager.FeatureCut(True, False, False, 0, 0, profil.b / 1000, 0, False, False, False, False, 0, 0, False, False, False, False, False, False, True)
+            part.FeatureManager.FeatureCut(True, False, False, swEndConditions_e.swEndCondBlind, swEndConditions_e.swEndCondBlind, profil.b / 1000, 0, False, False, False, False, 0, 0, False, False, False, False, False, False, True)
             myFeature = part.SelectionManager.GetSelectedObject6(1, -1)
             part.ClearSelection2(True)
 
