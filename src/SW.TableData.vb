@@ -5,7 +5,6 @@ Imports System.Math
 Imports SolidWorks.Interop.swconst
 Imports SolidWorks.Interop.sldworks
 Imports SolidWorks.Interop.swcommands
-Imports SolidWorks.Interop.sldetdrwxout
 Imports SolidWorks.Interop.swpublished
 
 Partial Module SW
