@@ -96,7 +96,6 @@ Namespace SWSKAddin
         ''' </summary>
         Public Function DisconnectFromSW() As Boolean Implements SwAddin.DisconnectFromSW
             Dim remAllMenus As Boolean
-            Dim isOK As Boolean
             Dim menuTitle As String
 
             ' RemoveMenu finds the menu by its title, so the title must come from the same
@@ -127,9 +126,8 @@ Namespace SWSKAddin
                 SwApp = Nothing
             End If
             GC.Collect()
-            isOK = True
 
-            Return isOK
+            Return True
         End Function
 
         ''' <summary>

@@ -156,10 +156,10 @@ Partial Public Class SWSKAddin
         Dim name As String
         name = "GearTrain4"
         Dim lpos As Short = 0
-        Dim gpah As Boolean = True
-        Dim gplr As Boolean = False
+        Dim fromDrawing As Boolean = True
+        Dim herstelldaten As Boolean = False
         Dim s As String
-        s = SW.loaddataCAD(name, lpos, gpah, gplr)
+        s = SW.loaddataCAD(name, lpos, fromDrawing, herstelldaten)
         ' GearTrain4 is the only type tried, and only "BREAK" aborts.
         If s = "BREAK" Then
             Return
@@ -178,10 +178,10 @@ Partial Public Class SWSKAddin
         Dim name As String
         name = "GearRack"
         Dim lpos As Short = 0
-        Dim gpah As Boolean = True
-        Dim gplr As Boolean = False
+        Dim fromDrawing As Boolean = True
+        Dim herstelldaten As Boolean = False
         Dim s As String
-        s = SW.loaddataCAD(name, lpos, gpah, gplr)
+        s = SW.loaddataCAD(name, lpos, fromDrawing, herstelldaten)
         gear = New ClGear
         ' Both rack menus read the same GearRack data. The pinion view uses lpos 0 with property
         ' set 5, and the rack view uses lpos 1 with set 4.
@@ -202,10 +202,10 @@ Partial Public Class SWSKAddin
         Dim name As String
         name = "GearRack"
         Dim lpos As Short = 0
-        Dim gpah As Boolean = True
-        Dim gplr As Boolean = False
+        Dim fromDrawing As Boolean = True
+        Dim herstelldaten As Boolean = False
         Dim s As String
-        s = SW.loaddataCAD(name, lpos, gpah, gplr)
+        s = SW.loaddataCAD(name, lpos, fromDrawing, herstelldaten)
         gear = New ClGear
         If s = "BREAK" Then
             Return
@@ -225,10 +225,10 @@ Partial Public Class SWSKAddin
         Dim name As String
         name = "BevelGearPair"
         Dim lpos As Short = 0
-        Dim gpah As Boolean = True
-        Dim gplr As Boolean = False
+        Dim fromDrawing As Boolean = True
+        Dim herstelldaten As Boolean = False
         Dim s As String
-        s = SW.loaddataCAD(name, lpos, gpah, gplr)
+        s = SW.loaddataCAD(name, lpos, fromDrawing, herstelldaten)
         ' The two bevel gear views differ only in lpos (0 or 1); both use property set 2.
         If s = "BREAK" Then
             Return
@@ -248,10 +248,10 @@ Partial Public Class SWSKAddin
         Dim name As String
         name = "BevelGearPair"
         Dim lpos As Short = 0
-        Dim gpah As Boolean = True
-        Dim gplr As Boolean = False
+        Dim fromDrawing As Boolean = True
+        Dim herstelldaten As Boolean = False
         Dim s As String
-        s = SW.loaddataCAD(name, lpos, gpah, gplr)
+        s = SW.loaddataCAD(name, lpos, fromDrawing, herstelldaten)
         If s = "BREAK" Then
             Return
         Else
@@ -270,10 +270,10 @@ Partial Public Class SWSKAddin
         Dim name As String
         name = "Zahnwelle"
         Dim lpos As Short = 0
-        Dim gpah As Boolean = True
-        Dim gplr As Boolean = False
+        Dim fromDrawing As Boolean = True
+        Dim herstelldaten As Boolean = False
         Dim s As String
-        s = SW.loaddataCAD(name, lpos, gpah, gplr)
+        s = SW.loaddataCAD(name, lpos, fromDrawing, herstelldaten)
         ' The two Zahnwelle views differ only in lpos (0 or 1); both use property set 1.
         If s = "BREAK" Then
             Return
@@ -293,10 +293,10 @@ Partial Public Class SWSKAddin
         Dim name As String
         name = "Zahnwelle"
         Dim lpos As Short = 0
-        Dim gpah As Boolean = True
-        Dim gplr As Boolean = False
+        Dim fromDrawing As Boolean = True
+        Dim herstelldaten As Boolean = False
         Dim s As String
-        s = SW.loaddataCAD(name, lpos, gpah, gplr)
+        s = SW.loaddataCAD(name, lpos, fromDrawing, herstelldaten)
         If s = "BREAK" Then
             Return
         Else
