@@ -2,7 +2,7 @@
 ' it prints what it was asked and, when it was handed data, stores that data unchanged as the
 ' result in the given calcfile, as the service's "save to CAD" would.
 '
-' Command line (as OpenModul/OpenHelp in src/SWSKAddin/SWSKAddin.5.vb build it):
+' Command line (as OpenModul/OpenHelp in src/SWSKAddin/SWSKAddin.CalcService.vb build it):
 '   CalcService.exe <module key> -lang <language> [-data <transfer file>] [-name <data name>]
 '                   [-index <n>] [-calcfile <result file>] [-user <account name>]
 ' The account's password comes in the environment variable CALCSERVICE_PASSWORD, never on the
