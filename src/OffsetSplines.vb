@@ -139,8 +139,9 @@ Module OffsetSplines
         Dim halbeSehne As Double
         Dim seiteAgegenWinkel As Double
 
-        ' radiusVerhaeltnis only rescales, so halbeSehne ends up as newR * prozent. With newR = 0 and a positive
-        ' fraeserRadius, radiusVerhaeltnis is infinite and halbeSehne is 0, so the sag below is 0.
+        ' radiusVerhaeltnis only rescales, so halbeSehne ends up as newR * prozent. With newR = 0
+        ' and a positive fraeserRadius, radiusVerhaeltnis is infinite and halbeSehne is 0, so the
+        ' sag below is 0.
         radiusVerhaeltnis = fraeserRadius / newR
         halbeSehne = fraeserRadius * prozent
         halbeSehne = halbeSehne / radiusVerhaeltnis
@@ -314,7 +315,7 @@ Module OffsetSplines
         Dim newArray() As Double
         Dim array() As Double
 
-        ebenenName = "" 'Namen des Callouts initialisieren
+        ebenenName = "" 'Namen der Ebene initialisieren
         callout = Nothing
         '----------------------------------------------------------------------  
 
